@@ -1,0 +1,11 @@
+namespace BeldaZo.Model
+{
+    public class Usage
+    {
+        public int SINumber { get; set; }
+
+        public string Category { get; set; }
+
+        public int Count { get; set; }
+    }
+}
