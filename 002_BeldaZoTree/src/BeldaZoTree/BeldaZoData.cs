@@ -549,6 +549,8 @@ namespace BeldaZoTree
           {
             blsDay = false;
           }
+          if (blsDay)
+            break;
         }          
       }
       catch (Exception)

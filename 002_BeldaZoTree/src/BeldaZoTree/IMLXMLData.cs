@@ -101,7 +101,8 @@ namespace BeldaZoTree
         }
       }
 
-      sDescripionCat = descItemsFld.Count > 0 ? descItemsFld[0].ItemText : "";
+      if (sDescripionCat == "")
+        sDescripionCat = descItemsFld.Count > 0 ? descItemsFld[0].ItemText : "";
        
       if (!string.IsNullOrEmpty(sDescripionCat))
       {
