@@ -14,7 +14,6 @@ using LorroRen.Views.Admin;
 using LorroRen.Views.Report;
 using Microsoft.Win32;
 using BELDAZO.Views.Admin;
-using BELDAZO.Views.LeftMenu;
 using BeldaZo.Model;
 
 namespace BELDAZO
@@ -76,7 +75,7 @@ namespace BELDAZO
                 // Shuts down the whole application, not just this window, so any other open
                 // windows close as well. The base call below still runs, so Closing subscribers
                 // are raised.
-                App.Current.Shutdown();
+                LorroRen.App.Current.Shutdown();
             }
             base.OnClosing(e);
         }
@@ -224,7 +223,7 @@ namespace BELDAZO
         {
             try
             {
-                var p = new Views.LeftMenu.ReportHome(this);
+                var p = new ReportHome(this);
                 maincontainer.Navigate(p);
                 Submenu.Visibility = System.Windows.Visibility.Hidden;
                 Container.SetValue(Grid.ColumnProperty, 1);
@@ -400,7 +399,7 @@ namespace BELDAZO
                     }
                     else if (CommonSettings.userInfo.product == "E")
                     {
-                        var p = new BELDAZO.Views.LeftMenu.ReportHome(this);
+                        var p = new BELDAZO.ReportHome(this);
                         maincontainer.Navigate(p);
                         Submenu.Visibility = System.Windows.Visibility.Hidden;
                         Container.SetValue(Grid.ColumnProperty, 1);

@@ -26,6 +26,8 @@ using System.Web.UI.WebControls;
 
 namespace BeldaZo.ViewModel.Admin
 {
+    // The tree's global BeldaZoUserInfoEx (PascalCase) would win over the using above; the app reads this one.
+    using BeldaZoUserInfoEx = LorroRen.Model.BeldaZoUserInfoEx;
     /// <summary>
     /// View model for the device list page. The grid load and the profile update run on worker
     /// threads. Every other network call runs on the thread that invokes the command and blocks it
@@ -915,7 +917,7 @@ namespace BeldaZo.ViewModel.Admin
             {
                 Dictionary<int, string> M_temp = new Dictionary<int, string>();
                 int deviceid = CommonSettings.userInfo.userID;
-                int tocken = CommonSettings.Settingstocken;
+                string tocken = CommonSettings.Settingstocken;
                 // SettingsList is replaced before the request, so a failed request leaves it empty
                 // rather than holding the previous profiles.
                 SettingsList = new List<SettingsData>();
@@ -977,7 +979,7 @@ namespace BeldaZo.ViewModel.Admin
             try
             {
                 int deviceid = CommonSettings.userInfo.userID;
-                int tocken = CommonSettings.Settingstocken;
+                string tocken = CommonSettings.Settingstocken;
                 string username = CommonSettings.userInfo.username;
                 // SelRow and SearchText are read when the request is built, so changes made while
                 // it is in flight apply only to the next load.

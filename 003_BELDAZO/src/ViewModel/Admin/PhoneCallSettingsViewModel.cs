@@ -21,7 +21,6 @@ using Amazon;
 using Amazon.S3;
 using LorroRen;
 using LorroRen.Common;
-using LorroRen.Interface;
 using Amazon.S3.Model;
 using Amazon.S3.Transfer;
 using System.Windows.Input;

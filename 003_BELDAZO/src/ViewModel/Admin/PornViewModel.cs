@@ -11,13 +11,11 @@ using BeldaZoTree;
 using BeldaZo.Model;
 using BeldaZo.Common;
 using Facebook;
-using BeldaZo.Helpers;
 using BeldaZo.Views.Admin;
 using LorroRen.Common;
 using LorroRen.Model;
 using LorroRen;
 using System.Windows;
-using BeldaZo.SettingsStore;
 
 namespace BeldaZo.ViewModel.Admin
 {

@@ -3,7 +3,6 @@ using BeldaZo.Common;
 using BeldaZo.Model;
 using BeldaZo.Views.Admin;
 using BELDAZO;
-using BELDAZO.Utilities;
 using BELDAZO.Views.Admin;
 using BeldaZoTree;
 using LorroRen.Common;

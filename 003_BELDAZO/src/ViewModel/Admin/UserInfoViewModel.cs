@@ -24,6 +24,8 @@ using MessageBox = System.Windows.MessageBox;
 
 namespace BeldaZo.ViewModel.Admin
 {
+    // The tree's global BeldaZoUserInfoEx (PascalCase) would win over the using above; the app reads this one.
+    using BeldaZoUserInfoEx = LorroRen.Model.BeldaZoUserInfoEx;
     /// <summary>
     /// The constructor makes four blocking web requests in turn: user info, serials, report option
     /// and languages. Each failure is logged on its own, and the later steps still run.

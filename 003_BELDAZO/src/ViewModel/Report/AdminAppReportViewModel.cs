@@ -13,6 +13,7 @@ namespace BeldaZo.ViewModel.Report
     using System.Web.Script.Serialization;
     using System.Windows;
     using System.Windows.Media;
+    using Application = System.Windows.Application;
 
     public class AdminAppReportViewModel : System.ComponentModel.INotifyPropertyChanged
     {

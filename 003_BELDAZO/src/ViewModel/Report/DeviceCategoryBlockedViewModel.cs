@@ -7,7 +7,6 @@ using System.Runtime.CompilerServices;
 using System.Windows.Media;
 using GalaSoft.MvvmLight.Command;
 using BeldaZo.Common;
-using BeldaZo.DAL;
 using BeldaZo.Model;
 using System.Net;
 using System.Web.Script.Serialization;

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using LorroRen.View.SubSiteUsage;
 using System.Windows.Media;
 using GalaSoft.MvvmLight.Command;
 using System.ComponentModel;

@@ -9,8 +9,6 @@ using System.Net;
 using System.IO;
 using BeldaZo.Model;
 using System.Web.Script.Serialization;
-using LorroRen.View.SubSiteUsage;
-using LorroRen.View;
 
 namespace BeldaZo.ViewModel.Report
 {

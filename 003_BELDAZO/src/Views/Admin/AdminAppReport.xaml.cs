@@ -3,7 +3,6 @@ using LorroRen.Common;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Controls.DataVisualization.Charting;
-using WindowsProgressRing;
 
 namespace BELDAZO.Views.Admin
 {

@@ -2,7 +2,6 @@ using System;
 using System.Windows;
 using System.Windows.Controls;
 using BeldaZo.ViewModel.Admin;
-using BeldaZo.Views.Controls;
 using BeldaZo.Views.Admin;
 using LorroRen.Common;
 

@@ -6,8 +6,6 @@ using BeldaZo.Model;
 using BeldaZo.Common;
 using LorroRen.Common;
 using LorroRen;
-using BeldaZo.Model.Admin;
-using BeldaZo.Views.Controls;
 
 namespace BELDAZO.Views.Admin
 {

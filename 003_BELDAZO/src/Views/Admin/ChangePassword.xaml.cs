@@ -13,7 +13,6 @@ using BeldaZo.Model;
 using LorroRen.Common;
 using LorroRen.Model;
 using LorroRen;
-using BeldaZo.Views.Controls;
 using BeldaZo.Views.Admin;
 
 namespace BELDAZO.Views.Admin

@@ -6,7 +6,6 @@ using BeldaZo.Common;
 using BeldaZo.ViewModel.Admin;
 using LorroRen.Common;
 using LorroRen;
-using BeldaZo.Views.Controls;
 
 namespace BELDAZO.Views.Admin
 {

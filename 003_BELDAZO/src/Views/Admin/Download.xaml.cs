@@ -2,7 +2,6 @@ using System;
 using System.Windows;
 using System.Windows.Controls;
 using BeldaZo.Common;
-using BeldaZo.Views.Controls;
 using LorroRen.Common;
 using LorroRen;
 using System.Diagnostics;

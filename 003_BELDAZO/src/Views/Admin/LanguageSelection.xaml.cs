@@ -1,7 +1,4 @@
-using BeldaZo.BaseClasses;
 using BeldaZo.Common;
-using BeldaZo.Data;
-using BeldaZo.Resources;
 using System.Net.Http;
 using System.Windows;
 using System.Windows.Controls;

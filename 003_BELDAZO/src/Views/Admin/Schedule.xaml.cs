@@ -1,7 +1,6 @@
 using System;
 using System.Windows;
 using System.Windows.Controls;
-using BeldaZo.Views.Controls;
 using BeldaZo.Views.Admin;
 
 namespace BELDAZO.Views.Admin

@@ -1,10 +1,6 @@
 using BeldaZo.Common;
 using BeldaZo.ViewModel.Report;
 using LorroRen.Common;
-using LorroRen.Helpers;
-using LorroRen.Shared;
-using LorroRen.ViewModel;
-using LorroRen.ViewModel.Report;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Controls.DataVisualization.Charting;

@@ -3,9 +3,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media.Animation;
 using BeldaZo;
-using LorroRen.Helpers;
 using LorroRen.Common;
-using LorroRen.ViewModel.Report;
 
 
 namespace BeldaZo.Views.Report

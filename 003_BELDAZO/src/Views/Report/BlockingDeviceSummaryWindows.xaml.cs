@@ -3,9 +3,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media.Animation;
 using BeldaZo;
-using LorroRen.Helpers;
 using BeldaZo.Common;
-using LorroRen.Shared;
 using LorroRen.Common;
 
 namespace BeldaZo.Views.Report

@@ -2,9 +2,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Controls.DataVisualization.Charting;
 using System.Windows.Media.Animation;
-using LorroRen.Helpers;
 using BeldaZo.ViewModel.Report;
-using Model.DataModel.Report;
 
 namespace BeldaZo.Views.Report
 {

@@ -7,8 +7,6 @@ using BeldaZo.ViewModel.Report;
 using System.Web.Script.Serialization;
 using LorroRen.Common;
 using BeldaZo.Common;
-using LorroRen.Windows.DeviceUsageWindows;
-using LorroRen.Windows.DeviceBlockingWindows;
 
 namespace BeldaZo.Views.Report
 {

@@ -19,6 +19,8 @@ using TextBox = System.Windows.Controls.TextBox;
 
 namespace BeldaZo.Views.User
 {
+    // The tree's global BeldaZoUserInfo (PascalCase) would win over the using above; the app reads this one.
+    using BeldaZoUserInfo = LorroRen.Model.BeldaZoUserInfo;
     /// <summary>
     /// Login.xaml 의 상호 작용 논리
     /// </summary>

@@ -21,7 +21,7 @@ using System.Web.Script.Serialization;
 using LorroRen;
 using LorroRen.Views.User;
 using BeldaZo.Model;
-using ST.Core.Lib.CheckNewUpdates;
+using static ST.Core.Lib.CheckNewUpdates;
 
 namespace BeldaZo.Views.User
 {

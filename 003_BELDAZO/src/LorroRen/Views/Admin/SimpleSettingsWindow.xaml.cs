@@ -10,11 +10,8 @@ using BeldaZo.Common;
 using BeldaZo.ViewModel;
 using BeldaZo.ViewModel.User;
 
-using ST.Core.Logger.Helper;
-using ST.AWSCloud.Helper;
 
 using System.Net.Http;
-using ST.Cloud.Common;
 
 namespace LorroRen.Views.Admin
 {

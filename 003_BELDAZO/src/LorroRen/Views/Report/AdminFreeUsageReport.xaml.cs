@@ -6,11 +6,6 @@ using BeldaZo.Common;
 
 using BELDAZO.Views.Admin;
 using BeldaZo.ViewModel.Admin;
-using ST.Cloud.ControlManager;
-using ST.Cloud.Common;
-using ST.Core.Logger.Helper;
-using BELDAZO.Views.User;
-using BeldaZo.Views.Notification;
 using BeldaZo.Common;
 using BeldaZo.ViewModel.Report;
 using LorroRen.Common;

@@ -1,16 +1,10 @@
 using System;
 using System.Windows;
 using System.Windows.Controls;
-using ST.Classic.Lib;
-using ST.Classic.Lib.Core;
-using ST.Cloud.ControlManager;
-using ST.Cloud.Common;
 
 using BeldaZo.Common;
 
-using BeldaZo.Views.Browser;
 
-using ST.Core.Logger.Helper;
 using BELDAZO;
 using BELDAZO.Views.Admin;
 using BeldaZo.Views.Report;

@@ -7,7 +7,7 @@ using BeldaZo.Views.Admin;
 using BeldaZo.Views.User;
 using LorroRen.Common;
 using LorroRen.Model;
-using ST.Core.Lib.CheckNewUpdates;
+using static ST.Core.Lib.CheckNewUpdates;
 using System;
 using System.Collections.Specialized;
 using System.IO;
@@ -25,10 +25,13 @@ using System.Windows;
 using System.Windows.Navigation;
 using System.Windows.Threading;
 using System.Xml;
-using mshtml;
+using Application = System.Windows.Application;
+using NameValueCollection = System.Collections.Specialized.NameValueCollection;
 
 namespace LorroRen.Views.User
 {
+    // The tree's global BeldaZoUserInfo (PascalCase) would win over the using above; the app reads this one.
+    using BeldaZoUserInfo = LorroRen.Model.BeldaZoUserInfo;
     /// <summary>
     /// Interaction logic for SocialLogIn.xaml
     /// </summary>
@@ -381,9 +384,9 @@ namespace LorroRen.Views.User
                 WebResponse myResponse1 = myrequest1.GetResponse();
                 StreamReader sr = new StreamReader(myResponse1.GetResponseStream());
                 string UserInfo = sr.ReadToEnd();
-                if (UserInfo == Properties.Resources.Invalid_apikey || UserInfo == Properties.Resources.Invalid_application_name || UserInfo == Properties.Resources.Authentication_failed_Invalid_0 || UserInfo == "Failed to process Api")
+                if (UserInfo == LorroRen.Resources.Invalid_apikey || UserInfo == LorroRen.Resources.Invalid_application_name || UserInfo == LorroRen.Resources.Authentication_failed_Invalid_0 || UserInfo == "Failed to process Api")
                 {
-                    MessageWindow message = new MessageWindow(Properties.Resources.Failed_to_create_user0);
+                    MessageWindow message = new MessageWindow(LorroRen.Resources.Failed_to_create_user0);
                     message.ShowDialog();
                     return;
                 }
@@ -392,11 +395,11 @@ namespace LorroRen.Views.User
                     int id = Convert.ToInt32(UserInfo);
                     if (id > 0)
                     {
-                        MessageWindow message = new MessageWindow(Properties.Resources.User_created_successfully);
+                        MessageWindow message = new MessageWindow(LorroRen.Resources.User_created_successfully);
                         message.ShowDialog();
                         if (!SaveDefaultSettings(EmailId, Password))
                         {
-                            MessageWindow mess = new MessageWindow(Properties.Resources.Failed_to_add_default_settings);
+                            MessageWindow mess = new MessageWindow(LorroRen.Resources.Failed_to_add_default_settings);
                             mess.ShowDialog();
                             return;
                         }
@@ -408,7 +411,7 @@ namespace LorroRen.Views.User
                     }
                     else if (id == -1)
                     {
-                        MessageWindow messss = new MessageWindow(Properties.Resources.User_with_the_same_email_id_al);
+                        MessageWindow messss = new MessageWindow(LorroRen.Resources.User_with_the_same_email_id_al);
                         messss.ShowDialog();
                     }
                 }
@@ -425,7 +428,7 @@ namespace LorroRen.Views.User
                 DeviceName.ShowDialog();
                 if (string.IsNullOrEmpty(CommonSettings.Devicename))
                 {
-                    MessageWindow messagess = new MessageWindow(Properties.Resources.Cannot_get_the_device_friendly);
+                    MessageWindow messagess = new MessageWindow(LorroRen.Resources.Cannot_get_the_device_friendly);
                     messagess.ShowDialog();
                 }
                 String Url = "http://api.service.example/BeldaZoUserWebApi/LoginandRetreiveUser" + "?Appname=" + "BeldaZoWindows" + "&Apikey=" + CommonSettings.Apikey + "&Username=" + email + "&Password=" + pwd;
@@ -464,9 +467,9 @@ namespace LorroRen.Views.User
                         return false;
                     }
                 }
-                else if (BeldaZoUserInfo != null && BeldaZoUserInfo.status.ToLower() == Properties.Resources.unverified)
+                else if (BeldaZoUserInfo != null && BeldaZoUserInfo.status.ToLower() == LorroRen.Resources.unverified)
                 {
-                    MessageWindow messages = new MessageWindow(Properties.Resources.Check_your_email_and_verify);
+                    MessageWindow messages = new MessageWindow(LorroRen.Resources.Check_your_email_and_verify);
                     messages.ShowDialog();
                     return true;
                 }
@@ -648,7 +651,7 @@ namespace LorroRen.Views.User
         {
             try
             {
-                string title = (GoogleBrowser.Document as IHTMLDocument2).body.outerHTML;
+                string title = ((dynamic)GoogleBrowser.Document).body.outerHTML;
                 if (title.Contains("Please copy this code"))
                 {
                     string RefreshAuth = string.Empty;
@@ -738,22 +741,22 @@ namespace LorroRen.Views.User
                     }
                     else
                     {
-                        return Properties.Resources.Invalid_User;
+                        return LorroRen.Resources.Invalid_User;
                     }
                 }
                 else
                 {
-                    MessageWindow text = new MessageWindow(Properties.Resources.Login_failed);
+                    MessageWindow text = new MessageWindow(LorroRen.Resources.Login_failed);
                     text.ShowDialog();
-                    return Properties.Resources.Login_Failed1;
+                    return LorroRen.Resources.Login_Failed1;
                 }
             }
             catch (Exception ex)
             {
                 ErrorAnalytics.ErrorLogAnalytics(ex, "ValidateLoginInLogin");
-                MessageWindow txt = new MessageWindow(Properties.Resources.Login_failed);
+                MessageWindow txt = new MessageWindow(LorroRen.Resources.Login_failed);
                 txt.ShowDialog();
-                return Properties.Resources.Login_Failed1;
+                return LorroRen.Resources.Login_Failed1;
             }
         }
 

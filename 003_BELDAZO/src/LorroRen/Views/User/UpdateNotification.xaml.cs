@@ -3,10 +3,6 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
 
-using ST.Cloud.ControlManager;
-using ST.Cloud.Common;
-using ST.Core.Logger.Helper;
-using ST.AWSCloud.Helper;
 
 namespace LorroRen.Views.User
 {

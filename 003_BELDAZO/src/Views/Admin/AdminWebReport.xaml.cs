@@ -1,0 +1,19 @@
+using System.Windows.Controls;
+
+namespace BELDAZO.Views.Admin
+{
+    /// <summary>
+    /// Report page that MainWindow and ReportHome open. Only its class is here so far; its
+    /// content comes with the report screens (issue 8).
+    /// </summary>
+    public partial class AdminWebReport : Page
+    {
+        MainWindow m_main;
+
+        public AdminWebReport(MainWindow main)
+        {
+            InitializeComponent();
+            m_main = main;
+        }
+    }
+}
