@@ -39,7 +39,7 @@ namespace LorroRen.Views.User
         {
             try
             {
-                string xeroUpdaterName = "LorroRen.exe";
+                string xeroUpdaterName = "LorroRen";
                 string file1 = string.Concat(System.IO.Directory.GetCurrentDirectory(), "\\", xeroUpdaterName, ".exe");
                 string file = string.Concat(System.IO.Directory.GetCurrentDirectory(), "\\update.exe");
                 this.Close();
