@@ -1,5 +1,6 @@
 namespace UnInstallPassword
 {
+    using BeldaZo.Common;
     using System;
     using System.IO;
     /// <summary>

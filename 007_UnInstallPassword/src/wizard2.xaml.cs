@@ -1,5 +1,6 @@
 namespace UnInstallPassword
 {
+    using BeldaZo.Common;
     using BeldaZo.Views.Admin;
     using Models;
     using System;
@@ -192,18 +193,19 @@ namespace UnInstallPassword
                             BeldaZo.Views.Admin.MessageWindow objMessageWindow = new BeldaZo.Views.Admin.MessageWindow("Authentication Success! Uninstallation continues...");
                             objMessageWindow.ShowDialog();
 
-                            this.SaveResult("true");
                             InitMachineID();
 
                             bool bRet = this.RemoveDevice(info.userID, CommonSettings.AuthInfo.ComputerID);
                             if (bRet)
                             {
+                                this.SaveResult("true");
                                 System.Windows.Application.Current.Shutdown();
                             }
                             else
                             {
                                 BeldaZo.Views.Admin.MessageWindow msgWindow = new BeldaZo.Views.Admin.MessageWindow("Failed to remove device");
                                 msgWindow.ShowDialog();
+                                this.SaveResult("fail");
                             }
                         }
                         else
@@ -328,7 +330,7 @@ namespace UnInstallPassword
         {
             try
             {
-                LorroRen.Views.User.SocialLogIn objGmailLogin = new LorroRen.Views.User.SocialLogIn(2, this.m_objWizardWindow);
+                LorroRen.Views.User.SocialLogIn objGmailLogin = new LorroRen.Views.User.SocialLogIn(2, null);
                 objGmailLogin.Show();
             }
             catch (Exception ex)
@@ -343,7 +345,7 @@ namespace UnInstallPassword
         {
             try
             {
-                LorroRen.Views.User.SocialLogIn objFbLogin = new LorroRen.Views.User.SocialLogIn(1, this.m_objWizardWindow);
+                LorroRen.Views.User.SocialLogIn objFbLogin = new LorroRen.Views.User.SocialLogIn(1, null);
                 objFbLogin.Show();
             }
             catch (Exception ex)

@@ -1,6 +1,5 @@
 namespace UnInstallPassword
 {
-    using mshtml;
     using System;
     using BeldaZo.Views.Admin;
     /// <summary>
