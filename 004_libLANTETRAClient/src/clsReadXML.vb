@@ -165,7 +165,12 @@ Public Class clsReadXML
 
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "application")
-            gg.EXEBlockString = LANTETRABlocks.GetChildContent("PTB")
+            ' PTB adds to the EXE list built from the blockitems above.
+            If gg.EXEBlockString = "" Then
+                gg.EXEBlockString = LANTETRABlocks.GetChildContent("PTB")
+            ElseIf LANTETRABlocks.GetChildContent("PTB") <> "" Then
+                gg.EXEBlockString = gg.EXEBlockString & "^" & LANTETRABlocks.GetChildContent("PTB")
+            End If
             gg.strAdHocURL = LANTETRABlocks.GetChildContent("WTB")
             gg.strNotify = LANTETRABlocks.GetChildContent("notify")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
@@ -307,7 +312,7 @@ Public Class clsReadXML
             End If
 
             gg.strPorn = strload
-            ' Must run after EXEBlockString is set from PTB, because it appends to that value.
+            ' Must run after EXEBlockString is set from the blockitems and PTB, because it appends to that value.
             GetWindowsSytemBlocking(gg)
             Dim rresult As String = ""
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
