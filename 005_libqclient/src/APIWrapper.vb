@@ -23,12 +23,21 @@ Public Class APIWrapper
     Private Const UpdateSettingURL = "UpdateSetting?Appname={0}&Apikey={1}&Userid={2}&Settingid={3}&Friendlyname={4}&Description={5}"
     Private Const ActivateDeviceURL = "ActivateDevice?Appname={0}&Apikey={1}&username={2}&Computername={3}"
 
+    ' The WebClient of the call in flight, so that Abort can cancel it from another thread.
+    Private client As WebClient = Nothing
+
     Public Sub New()
 
     End Sub
 
+    ''' <summary>
+    ''' Cancels the pending call: the waiting method then fails as on a network error.
+    ''' </summary>
     Public Sub Abort()
-
+        Dim pending As WebClient = client
+        If pending IsNot Nothing Then
+            pending.CancelAsync()
+        End If
     End Sub
 
     Public Function ActivateDevice(ByVal userName As String, ByVal computername As String, ByVal apiKey As String) As Integer
@@ -308,7 +317,7 @@ Public Class APIWrapper
     End Function
 
     Private Function GenericHTTPPostCall(ByVal url As String, ByRef paramFormatted As NameValueCollection) As String
-        Dim client As New WebClient()
+        client = New WebClient()
         Dim backlink() As Byte = client.UploadValues(url, paramFormatted)
         Dim response As String = Encoding.UTF8.GetString(backlink)
         Return response
@@ -316,7 +325,7 @@ Public Class APIWrapper
 
     Private Function GenericHTTPCall(ByVal paramFormatted As String) As String
         paramFormatted = GlobalObjects.GlobalAPIURL + paramFormatted
-        Dim client As New WebClient()
+        client = New WebClient()
         Return client.DownloadString(paramFormatted)
     End Function
 

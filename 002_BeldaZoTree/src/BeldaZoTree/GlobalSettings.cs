@@ -61,7 +61,10 @@ namespace BeldaZoTree
 
         }
 
-        public static string ApiURL = "https://api.service.example/";
+        // The API server from the program's .config (appSettings key "ApiURL"), or null: it replaces the
+        // built-in hosts here and in MachineUniqueIDs.
+        public static string ApiURLSetting = System.Configuration.ConfigurationManager.AppSettings["ApiURL"];
+        public static string ApiURL = ApiURLSetting ?? "https://api.service.example/";
 
         private static string version = "";
         private static string mode = "";

@@ -316,7 +316,7 @@ namespace BeldaZoTree
               UserID = Convert.ToInt32(arrInfo[0]);
               Email = arrInfo[1].Trim();
 
-              string u1 = "https://api.filterservice.example/IMLAdvancedUserSettings/";
+              string u1 = (GlobalSettings.ApiURLSetting ?? "https://api.filterservice.example/") + "IMLAdvancedUserSettings/";
               string u2 = "isSecuredConnection";
               string u3 = "BeldaZoWindows";
               string u4 = "<API_KEY>";
@@ -336,7 +336,7 @@ namespace BeldaZoTree
               {
                 //if the user does not require secured API access,
                 //revert to the old URL
-                GlobalSettings.ApiURL = "http://api.filterservice.example/";
+                GlobalSettings.ApiURL = GlobalSettings.ApiURLSetting ?? "http://api.filterservice.example/";
               }
             }
             SaveUIDToRegistry();

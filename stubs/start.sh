@@ -1,0 +1,22 @@
+#!/usr/bin/env bash
+# Starts the stand-ins for outside servers in the background on 127.0.0.1, each once, and waits
+# until each answers.
+set -e
+cd "$(dirname "$0")/.."
+
+answers() { (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null; }
+wait_for() { for _ in $(seq 60); do answers "$1" && return 0; sleep 1; done; echo "$2 did not start" >&2; return 1; }
+
+# S3 (s3rver, installed into stubs/S3 by `npm install --prefix stubs/S3`) on port 4568.
+if ! answers 4568; then
+  mkdir -p stubs/S3/data
+  setsid nohup node stubs/S3/node_modules/s3rver/bin/s3rver.js -a 127.0.0.1 -p 4568 -d stubs/S3/data --silent >/tmp/beldazo-s3rver.log 2>&1 &
+  wait_for 4568 s3rver
+fi
+
+# Cloud web API stand-in (stubs/CloudApi) on port 5080, its data in stubs/CloudApi/data.
+if ! answers 5080; then
+  [ -f stubs/CloudApi/bin/Debug/net48/CloudApi.exe ] || dotnet build stubs/CloudApi/CloudApi.csproj -v q
+  setsid nohup mono stubs/CloudApi/bin/Debug/net48/CloudApi.exe "$PWD/stubs/CloudApi/data" >/tmp/beldazo-cloudapi.log 2>&1 &
+  wait_for 5080 "cloud API stand-in"
+fi
