@@ -1,15 +1,30 @@
 #!/usr/bin/env bash
-# Starts each stand-in for an outside server in the background on 127.0.0.1, once, and waits until it answers.
+# Starts the stand-ins for outside servers in the background on 127.0.0.1, each once, and waits
+# until each answers.
 set -e
 cd "$(dirname "$0")/.."
 
 answers() { (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null; }
+wait_for() { for _ in $(seq 60); do answers "$1" && return 0; sleep 1; done; echo "$2 did not start" >&2; return 1; }
 
-# Sign-in WCF stand-in (stubs/BeldaZoLogin) on 127.0.0.1:8733; users in stubs/BeldaZoLogin/data/users.txt
+# S3 (s3rver, installed into stubs/S3 by `npm install --prefix stubs/S3`) on port 4568.
+if ! answers 4568; then
+  mkdir -p stubs/S3/data
+  setsid nohup node stubs/S3/node_modules/s3rver/bin/s3rver.js -a 127.0.0.1 -p 4568 -d stubs/S3/data --silent >/tmp/beldazo-s3rver.log 2>&1 &
+  wait_for 4568 s3rver
+fi
+
+# Cloud web API stand-in (stubs/CloudApi) on port 5080, its data in stubs/CloudApi/data.
+if ! answers 5080; then
+  [ -f stubs/CloudApi/bin/Debug/net48/CloudApi.exe ] || dotnet build stubs/CloudApi/CloudApi.csproj -v q
+  setsid nohup mono stubs/CloudApi/bin/Debug/net48/CloudApi.exe "$PWD/stubs/CloudApi/data" >/tmp/beldazo-cloudapi.log 2>&1 &
+  wait_for 5080 "cloud API stand-in"
+fi
+
+# Sign-in WCF stand-in (stubs/BeldaZoLogin) on port 8733; users in stubs/BeldaZoLogin/data/users.txt.
 if ! answers 8733; then
   dotnet build -v q -nologo -o stubs/BeldaZoLogin/bin/run stubs/BeldaZoLogin/BeldaZoLoginStub.csproj
   mkdir -p stubs/BeldaZoLogin/data
-  nohup mono stubs/BeldaZoLogin/bin/run/BeldaZoLoginStub.exe stubs/BeldaZoLogin/data/users.txt > stubs/BeldaZoLogin/bin/stand-in.log 2>&1 &
-  for i in $(seq 100); do answers 8733 && break; sleep 0.2; done
-  answers 8733
+  setsid nohup mono stubs/BeldaZoLogin/bin/run/BeldaZoLoginStub.exe stubs/BeldaZoLogin/data/users.txt > stubs/BeldaZoLogin/bin/stand-in.log 2>&1 &
+  wait_for 8733 "sign-in stand-in"
 fi
