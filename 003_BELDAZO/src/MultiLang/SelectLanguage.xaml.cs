@@ -198,7 +198,7 @@ namespace MultiLang
                 }
                 // Spanish moves to index 1 only once at least one entry exists; Portuguese moves
                 // there only once two exist; anything else is appended.
-                if (udf.EnglishName.Contains("Spanish") && lsttmpcultureinfo.Count > 0)
+                else if (udf.EnglishName.Contains("Spanish") && lsttmpcultureinfo.Count > 0)
                 {
                     lsttmpcultureinfo.Insert(1, udf);
                 }
@@ -245,10 +245,10 @@ namespace MultiLang
             switch (StartupMode)
             {
                 case enumStartupMode.ShowDialog:
-                    this.rbShow.IsChecked = false;
+                    this.rbShow.IsChecked = true;
                     break;
                 case enumStartupMode.UseDefaultCulture:
-                    this.rbDefault.IsChecked = false;
+                    this.rbDefault.IsChecked = true;
                     break;
                 case enumStartupMode.UseSavedCulture:
                     this.rbSelected.IsChecked = true;

@@ -222,11 +222,11 @@ namespace BeldaZo.ViewModel.Admin
                                 var tempuri = baseuri + methodname ;
                 var values = new NameValueCollection
                 {
-                    {"Apikey", "YOUR_API_KEY"},
-                    {"Appname" , "BeldaZoWindows"},
-                    {"Username " , username},
+                    {"Apikey", apikey},
+                    {"Appname" , appname},
+                    {"Username" , username},
                     {"Oldpassword", oldPassword},
-                    {"Oldpassword", newpassword}
+                    {"Newpassword", newpassword}
                 };
                                 // UploadValues sends the collection as a form-encoded POST and
                                 // blocks until the reply arrives. A non-success HTTP status throws

@@ -687,11 +687,6 @@ namespace BeldaZo.ViewModel.Admin
                         HttpWebResponse DeviceUpdateResponse = (HttpWebResponse)DeviceUpdateRequest.GetResponse();
                         StreamReader DeviceUpdateSreader = new StreamReader(DeviceUpdateResponse.GetResponseStream());
                         string DeviceUpdateSresult = DeviceUpdateSreader.ReadToEnd();
-                        if (DeviceUpdateSresult == "Success")
-                        {
-                            m_lstSelectedDevices = new List<Device>();
-                            return;
-                        }
                     }
                     m_lstSelectedDevices = new List<Device>();
                     LoadDeviceGrid();

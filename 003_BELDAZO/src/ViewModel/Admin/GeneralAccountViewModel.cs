@@ -220,7 +220,7 @@ namespace BeldaZo.ViewModel.Admin
                     savedSettings = serializer.Deserialize<SettingsForDB>(readoutput2);
                 }
                 // A SettingID above 0 is the only sign that a settings object came back.
-                if (savedSettings != null & savedSettings.SettingID > 0)
+                if (savedSettings != null && savedSettings.SettingID > 0)
                 {
                     var fileTransferUtility = new TransferUtility(S3Client);
                     GetObjectRequest request = new GetObjectRequest();

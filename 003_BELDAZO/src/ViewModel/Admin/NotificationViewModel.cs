@@ -59,6 +59,7 @@ namespace BeldaZo.ViewModel.Admin
             set
             {
                 _notify = value;
+                BeldaZo.Common.CommonSettings.m_settGUI.lockData.IsShowNotification = _notify;
                 OnPropertyChanged("Notify");
             }
         }
@@ -73,7 +74,6 @@ namespace BeldaZo.ViewModel.Admin
                 Notify1 = BeldaZo.Common.CommonSettings.m_settGUI.lockData.NotificationMessage1;
                 Notify2 = BeldaZo.Common.CommonSettings.m_settGUI.lockData.NotificationMessage2;
                 Notify3 = BeldaZo.Common.CommonSettings.m_settGUI.lockData.NotificationMessage3;
-                // Notify only mirrors IsShowNotification; its setter does not write the flag back.
                 Notify = BeldaZo.Common.CommonSettings.m_settGUI.lockData.IsShowNotification;
 
             }

@@ -467,7 +467,7 @@ namespace BeldaZo.ViewModel.Admin
         /// Replaces lockData with the stored settings file. Nothing is changed unless both userID
         /// and settingsId are greater than zero.
         /// </summary>
-        void LoadBeldaZoData()
+        public void LoadBeldaZoData()
         {
             try
             {

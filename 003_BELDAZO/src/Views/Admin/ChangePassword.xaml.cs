@@ -170,8 +170,8 @@ namespace BELDAZO.Views.Admin
                                     var pairs =
                                         new NameValueCollection
                                         {
-                                { "Apikey", "YOUR_API_KEY" },
-                                { "Appname", "BeldaZoWindows" },
+                                { "Apikey", apicalentication },
+                                { "Appname", appicalentication },
                                 { "Username", User },
                                 { "Oldpassword", OldPassword },
                                 { "Newpassword", NewPassword }

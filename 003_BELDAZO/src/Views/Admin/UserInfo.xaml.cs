@@ -34,8 +34,8 @@ namespace BELDAZO.Views.Admin
         #endregion
 
         /// <summary>
-        /// Maps the stored language name to its position in cbLanguage. The indices must follow the
-        /// ComboBoxItem order in XAML, so "French" is item 11.
+        /// Maps the stored language name to its position in cbLanguage. The indices follow the
+        /// AvailableLanguage list in language-id order, so "French" is item 11.
         /// </summary>
         public void SelIndex()
         {
@@ -108,9 +108,8 @@ namespace BELDAZO.Views.Admin
         }
 
         /// <summary>
-        /// Initialized fires while InitializeComponent is still parsing: the items are added by
-        /// then, but the constructor has not yet stored the view model or handed it the main
-        /// window. So SelIndex relies only on CommonSettings.
+        /// Runs on Loaded, once the bound language list is in the combo box. SelIndex relies only
+        /// on CommonSettings.
         /// </summary>
         private void cbLanguage_Initialized(object sender, EventArgs e)
         {

@@ -73,11 +73,7 @@ namespace ST.Core.Lib
                 }
               
 
-                if (version != LorroRen.Common.AppSettings.Version && !string.IsNullOrEmpty(LorroRen.Common.AppSettings.Version))
-                {
-                    m_Status = "Start";
-                }
-                else
+                if (version == LorroRen.Common.AppSettings.Version || string.IsNullOrEmpty(LorroRen.Common.AppSettings.Version))
                 {
                     LorroRen.Common.AppSettings.Version = version;
                     Thread settingsthread = new Thread(SaveSettingsHistory);
