@@ -1,19 +1,19 @@
+using BeldaZo.ViewModel.Report;
 using System.Windows.Controls;
 
 namespace BELDAZO.Views.Admin
 {
     /// <summary>
-    /// Report page that MainWindow and ReportHome open. Only its class is here so far; its
-    /// content comes with the report screens (issue 8).
+    /// Per-day report of all the user's devices, opened from ReportHome and MainWindow's report menu.
     /// </summary>
     public partial class AdminSmsReport : Page
     {
-        MainWindow m_main;
-
+        AdminSMSReportViewModel viewmodel;
         public AdminSmsReport(MainWindow main)
         {
             InitializeComponent();
-            m_main = main;
+            viewmodel = this.DataContext as AdminSMSReportViewModel;
+            BeldaZo.Common.CommonSettings.BackObject = "AdminSMS";
         }
     }
 }

@@ -1,19 +1,20 @@
+using BeldaZo.ViewModel.Report;
 using System.Windows.Controls;
 
 namespace BELDAZO.Views.Admin
 {
     /// <summary>
-    /// Report page that MainWindow and ReportHome open. Only its class is here so far; its
-    /// content comes with the report screens (issue 8).
+    /// Per-day report of all the user's devices, opened from ReportHome, SimpleReport and
+    /// MainWindow's menus.
     /// </summary>
     public partial class AdminWebReport : Page
     {
-        MainWindow m_main;
-
+        AdminWebReportViewModel viewmodel;
         public AdminWebReport(MainWindow main)
         {
             InitializeComponent();
-            m_main = main;
+            viewmodel = this.DataContext as AdminWebReportViewModel;
+            BeldaZo.Common.CommonSettings.BackObject = "AdminWeb";
         }
     }
 }
