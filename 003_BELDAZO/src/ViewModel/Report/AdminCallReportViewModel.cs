@@ -400,8 +400,8 @@ namespace BeldaZo.ViewModel.Report
 
         #region ValueConverter
         /// <summary>
-        /// Convert takes a Visibility and returns true only for Visible. ConvertBack takes a bool
-        /// and returns Visible or Collapsed, never Hidden. Any other input type throws
+        /// Convert takes a bool and returns Visible or Collapsed, never Hidden. ConvertBack takes a
+        /// Visibility and returns true only for Visible. Any other input type throws
         /// NotImplementedException.
         /// </summary>
         public class Bool2Visibility : IValueConverter
@@ -411,19 +411,19 @@ namespace BeldaZo.ViewModel.Report
 
             public object Convert(object value, Type targetType, object parameter, System.Globalization.CultureInfo culture)
             {
-                if (value is Visibility)
+                if (value is bool)
                 {
-
-                    return ((Visibility)value == Visibility.Visible) ? true : false;
+                    return ((bool)value) ? Visibility.Visible : Visibility.Collapsed;
                 }
                 throw new NotImplementedException();
             }
 
             public object ConvertBack(object value, Type targetType, object parameter, System.Globalization.CultureInfo culture)
             {
-                if (value is bool)
+                if (value is Visibility)
                 {
-                    return ((bool)value) ? Visibility.Visible : Visibility.Collapsed;
+
+                    return ((Visibility)value == Visibility.Visible) ? true : false;
                 }
                 throw new NotImplementedException();
             }

@@ -301,7 +301,7 @@ namespace BeldaZo.ViewModel.Report
                 // padding.
                 if (userid > 0)
                 {
-                    string devicedetails = new StreamReader(WebRequest.Create(CommonSettings.ReportBaseURI + "GetSMSLogsPerDay" + "?appname="
+                    string devicedetails = new StreamReader(WebRequest.Create(CommonSettings.ReportBaseURI + "SMSPerDay" + "?appname="
                         + CommonSettings.ApplicationName + "&apikey=" + CommonSettings.ApiKey + "&Userid=" +
                       userid + "&Range=" + days + "&Device=" + "").GetResponse().GetResponseStream()).ReadToEnd();
                     JavaScriptSerializer js = new JavaScriptSerializer();

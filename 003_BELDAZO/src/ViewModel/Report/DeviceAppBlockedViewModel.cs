@@ -195,12 +195,12 @@ namespace BeldaZo.ViewModel.Report
                     if (userID > 0)
                     {
                         string URI = CommonSettings.ReportBaseURI;
-                        string functionname = "Top10AppsUsed";
+                        string functionname = "Top10AppsBlocked";
 
                         #region CF72
                         // Range is the day count passed in. The request blocks the calling thread
                         // until the whole body has been read.
-                        var request = (HttpWebRequest)System.Net.WebRequest.Create(URI + functionname + "?appname=" + CommonSettings.ApplicationName + "&apikey=" + CommonSettings.ApiKey + "&Userid=" + userID + "&Range=" + days + "&Device=" + "");
+                        var request = (HttpWebRequest)System.Net.WebRequest.Create(URI + functionname + "?appname=" + CommonSettings.ApplicationName + "&apikey=" + CommonSettings.ApiKey + "&Userid=" + userID + "&Range=" + days + "&Device=" + deviceid);
                         var response = request.GetResponse();
                         string apptop10blockedresponse = new System.IO.StreamReader(response.GetResponseStream()).ReadToEnd();
 
@@ -224,7 +224,6 @@ namespace BeldaZo.ViewModel.Report
                                 list.Count = "";
 
                                 AppList.Add(list);
-                                _appGraphlist = null;
                             }
                             else
                             {
@@ -241,11 +240,6 @@ namespace BeldaZo.ViewModel.Report
                                     list.SINumber = isnumber.ToString();
                                     list.AppName = appList[i].AppName;
                                     graph.Name = appList[i].AppName;
-
-                                    // The chart label ends up as the 1-based serial number, so
-                                    // each bar matches the SINumber of the table row with the same
-                                    // index. For example, the third app is labelled "3".
-                                    graph.Name = isnumber.ToString();
                                     list.Count = appList[i].Count.ToString();
                                     // Convert.ToInt32 throws for non-numeric text, and the catch
                                     // then stops the load partway through.

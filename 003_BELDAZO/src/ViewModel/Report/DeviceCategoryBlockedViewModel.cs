@@ -44,7 +44,7 @@ namespace BeldaZo.ViewModel.Report
             set
             {
                 _categoryGraphlist = value;
-                OnPropertyChanged("DeviceGraphList");
+                OnPropertyChanged("CategoryGraphList");
             }
         }
         #region colorchanges

@@ -288,7 +288,7 @@ namespace BeldaZo.ViewModel.Report
                     DevicegraphViewModel.Count = 0;
                     GroupGraphList.Add(DevicegraphViewModel);
                 }
-                OnPropertyChanged("CategoryGraphList");
+                OnPropertyChanged("GroupGraphList");
             }
             catch (Exception Ex)
             {

@@ -45,7 +45,7 @@ namespace BeldaZo.ViewModel.Report
             set
             {
                 _keywordGraphlist = value;
-                OnPropertyChanged("KewordGraphList");
+                OnPropertyChanged("KeywordGraphList");
             }
         }
         private Brush _dayforeground;

@@ -131,8 +131,7 @@ namespace BeldaZo.ViewModel.Report
         public RelayCommand<Object> LastWeek { get; set; }
         public RelayCommand<Object> LastMonth { get; set; }
         /// <summary>
-        /// Chart labels already handed out by splitstring. Nothing here clears it between loads, so
-        /// a label used on an earlier load counts as taken on later ones.
+        /// Chart labels already handed out by splitstring since LoadTopSiteList last cleared it.
         /// </summary>
         public List<string> urls = new List<string>();
         public DeviceSiteUsageViewModel()
@@ -216,16 +215,17 @@ namespace BeldaZo.ViewModel.Report
             }
         }
         /// <summary>
-        /// Makes a short chart label from the text before the first dot, e.g. "example.com" gives
-        /// "example". If that short form is already in urls, the full name is returned instead, so
-        /// "example.org" after "example.com" keeps its full name. A name without a dot is used
-        /// whole. Each returned label is recorded in urls. A null name is logged and returns null.
+        /// Makes a short chart label from the text before the first dot, after any "www.", e.g.
+        /// "www.example.com" gives "example". If that short form is already in urls, the full name
+        /// is returned instead, so "example.org" after "example.com" keeps its full name. A name
+        /// without a dot is used whole. Each returned label is recorded in urls. A null name is
+        /// logged and returns null.
         /// </summary>
         public string splitstring(string name)
         {
             try
             {
-                string tempstring = name;
+                string tempstring = name.Replace("www.", string.Empty);
                 if (tempstring.Contains('.'))
                 {
                     var len = tempstring.IndexOf('.');
@@ -265,6 +265,7 @@ namespace BeldaZo.ViewModel.Report
                 var device = BeldaZo.Common.CommonSettings.DeviceId;
                 WebSiteList = new ObservableCollection<Website>();
                 SiteGraphList = new ObservableCollection<TopSiteUsageViewModel.SiteGraph>();
+                urls.Clear();
                 if (userId > 0)
                 {
                     var baseUri = BeldaZo.Common.CommonSettings.ReportBaseURI;

@@ -259,7 +259,6 @@ namespace BeldaZo.ViewModel.Report
                             app.AppName = "";
                             app.Count = "";
                             AppList.Add(app);
-                            _appGraphlist = null;
                         }
                         else
                         {
@@ -274,7 +273,7 @@ namespace BeldaZo.ViewModel.Report
                                 app.AppName = obj[i].AppName;
 
                                 appgraph.Name = obj[i].AppName;
-                                appgraph.Name = sno.ToString();
+                                appgraph.Name = splitstring(appgraph.Name);
                                 app.Count = obj[i].Count.ToString();
                                 // Count arrives as text. Null converts to 0, while text that is
                                 // not a whole number throws and stops the loop, leaving the rows

@@ -207,9 +207,9 @@ namespace BeldaZo.ViewModel.Report
                                 // One-based position in server order, e.g. the first device shows
                                 // "1".
                                 devices.SINumber = (z + 1).ToString();
-                                // The table's Device column and the chart label both take the
-                                // response's FriendlyName, not its Device field.
-                                devices.Device = (openApp[z].FriendlyName);
+                                // The chart label is the response's FriendlyName.
+                                devices.Device = (openApp[z].Device);
+                                devices.FriendlyName = (openApp[z].FriendlyName);
                                 devicegraph.Name = (openApp[z].FriendlyName);
                                 devices.Count = (openApp[z].Count.ToString());
                                 // An unconvertible count throws here and stops the load at this

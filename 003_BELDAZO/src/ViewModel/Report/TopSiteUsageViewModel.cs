@@ -87,8 +87,7 @@ namespace BeldaZo.ViewModel.Report
         public RelayCommand<object> LastMonth { get; set; }
         #endregion
         /// <summary>
-        /// Holds every label splitstring has returned. Nothing in this class clears it, so labels
-        /// from earlier loads still count as taken.
+        /// Holds every label splitstring has returned since LoadTopSiteList last cleared it.
         /// </summary>
         public List<string> urls = new List<string>();
 
@@ -177,14 +176,14 @@ namespace BeldaZo.ViewModel.Report
         /// splitstring
         /// </summary>
         /// <param name="name">Url</param>
-        /// <returns>returns the url up to its first dot, or the whole url if that part was already used</returns>
+        /// <returns>returns the url without "www." up to its first dot, or the whole url if that part was already used</returns>
         public string splitstring(string name)
         {
             // A null name throws inside the try. The error is logged and null becomes the graph
             // label.
             try
             {
-                string URL = name;
+                string URL = name.Replace("www.", string.Empty);
                 // A name with no dot is kept whole.
                 if (URL.Contains('.'))
                 {
@@ -220,6 +219,7 @@ namespace BeldaZo.ViewModel.Report
                 int userid = CommonSettings.userInfo.userID;
                 WebSiteList = new ObservableCollection<Website>();
                 SiteGraphList = new ObservableCollection<SiteGraph>();
+                urls.Clear();
                 if (userid > 0)
                 {
                     #region New Top Site Usage

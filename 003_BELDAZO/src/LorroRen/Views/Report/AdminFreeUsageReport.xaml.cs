@@ -23,9 +23,8 @@ namespace LorroRen.Views.Report
         {
             this.InitializeComponent();
             m_main = main;
-            // Replaces the instance created at the field; the 'as' cast leaves null when
-            // DataContext is not an AdminFreeHistoryViewModel.
-            objAdminFreeHistoryViewModel = this.DataContext as AdminFreeHistoryViewModel;
+            // The counters fetched by the instance created at the field are what the page shows.
+            this.DataContext = objAdminFreeHistoryViewModel;
         }
 
         private void Subscribe_Click(object sender, RoutedEventArgs e)
