@@ -8,6 +8,19 @@ Imports libqclient
 ''' </summary>
 Public Class CheckForExpiry
 
+    ' When the licence and the version were last checked.
+    Public Shared LastTimeExpiredChecked As Date
+    Public Shared LastVersionCheck As Date
+    ' What the last licence check found: a lapsed licence means free mode with a daily block limit.
+    Public Shared BlockLimit As Integer = -1
+    Public Shared IsExpired As Boolean = False
+    Public Shared IsFree As Boolean = False
+    ' Settings that RefreshData downloaded, for the blocking loop to take (under lockSettingsData).
+    Public Shared lockSettingsData As New ReaderWriterLockSlim()
+    Public Shared IsUpdateDownloaded As Boolean = False
+    Public Shared temporaryObj As libqclient.SettingsForGUI = Nothing
+    Public Shared dtLastUpdateTime As DateTime
+
     Private Shared Sub ThreadCheckForExpiry()
         LastTimeExpiredChecked = Date.Now
         Dim oAPiWrapper As New libqclient.APIWrapper

@@ -36,6 +36,7 @@ Partial Class DSrvForm1
         '
         'Timer1
         '
+        Me.Timer1.Enabled = True
         Me.Timer1.Interval = 3000
         '
         'Button1

@@ -7,6 +7,8 @@ Imports libqclient
 Public Class DSrvForm1
 
     Dim oBeldaZoDataLocal As BeldaZoData = Nothing
+    ' Write time of the message file when it was last read.
+    Dim dtLastMessage As Date
 
     ''' <summary>
     ''' Fires every 3 seconds while enabled. Errors are swallowed and the next tick retries.
@@ -14,9 +16,10 @@ Public Class DSrvForm1
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
 
         Try
+            CheckForUpdates()
             If oBeldaZoDataLocal.IsBeldaZoEnabled Then
                 If oBeldaZoDataLocal.CheckScheduler() Then 'check scheduler if enabled
-                    clsIMLBlocker.Main(oBeldaZoDataLocal, GlobalData.IsFreeVersion, GlobalObjects.BlockLimit)
+                    clsIMLBlocker.Main(oBeldaZoDataLocal, GlobalData.IsFreeVersion, GlobalData.BlockLimit)
                 End If
             End If
         Catch oExc As Exception
@@ -45,8 +48,57 @@ Public Class DSrvForm1
         MsgBox(IO.File.GetLastWriteTime("C:/programdata/iml/iml.xml").ToString)
     End Sub
 
+    ''' <summary>
+    ''' Loads the machine's identity and user, then checks the licence and fetches this computer's
+    ''' settings, each on its own thread; CheckForUpdates hands the settings to the form. Messages
+    ''' left before the start are not acted on.
+    ''' </summary>
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        dtLastMessage = IO.File.GetLastWriteTime(GlobalSettings.GetMessageFilePath())
+        GlobalObjects.InitMachineID()
+        CheckForExpiry.CheckExpiry()
+        CheckForExpiry.RefreshData()
+    End Sub
 
+    ''' <summary>
+    ''' Takes the settings that CheckForExpiry.RefreshData downloaded, then acts on a new message
+    ''' that the other parts wrote to the message file: "whitelisturl;&lt;minutes&gt;;&lt;host&gt;"
+    ''' allows the host for that long, "update" fetches the settings again, "userfirsttime" and
+    ''' "useridchanged" load the new user and check its licence and settings, "uninstall" ends the
+    ''' program.
+    ''' </summary>
+    Public Sub CheckForUpdates()
+        CheckForExpiry.lockSettingsData.EnterWriteLock()
+        Try
+            If CheckForExpiry.IsUpdateDownloaded AndAlso CheckForExpiry.temporaryObj.lockData IsNot Nothing Then
+                If oBeldaZoDataLocal IsNot Nothing Then CheckForExpiry.temporaryObj.lockData.TemporaryURLs = oBeldaZoDataLocal.TemporaryURLs
+                oBeldaZoDataLocal = CheckForExpiry.temporaryObj.lockData
+            End If
+            CheckForExpiry.IsUpdateDownloaded = False
+        Finally
+            CheckForExpiry.lockSettingsData.ExitWriteLock()
+        End Try
+
+        Dim msgFile As String = GlobalSettings.GetMessageFilePath()
+        If IO.File.GetLastWriteTime(msgFile) = dtLastMessage Then Return
+        dtLastMessage = IO.File.GetLastWriteTime(msgFile)
+        If Not IO.File.Exists(msgFile) Then Return
+        Dim msg() As String = IO.File.ReadAllText(msgFile).Trim().Split(";"c)
+        Select Case msg(0)
+            Case "whitelisturl"
+                If oBeldaZoDataLocal IsNot Nothing AndAlso msg.Length = 3 Then
+                    oBeldaZoDataLocal.TemporaryURLs(msg(2)) = Date.Now.AddMinutes(Val(msg(1)))
+                End If
+            Case "update"
+                CheckForExpiry.RefreshData()
+            Case "userfirsttime", "useridchanged"
+                GlobalSettings.AuthInfo.LoadUFromRegistry()
+                CheckForExpiry.CheckExpiry()
+                CheckForExpiry.RefreshData()
+            Case "uninstall"
+                Timer1.Enabled = False
+                Close()
+        End Select
     End Sub
 
 
@@ -61,6 +113,7 @@ Public Class DSrvForm1
     Private Sub Button6_Click(sender As Object, e As EventArgs) Handles Button6.Click
         Try
             ' Passes GlobalData.BlockLimit, the value the licence check sets, and shows any error.
+            CheckForUpdates()
             clsIMLBlocker.Main(oBeldaZoDataLocal, GlobalData.IsFreeVersion, GlobalData.BlockLimit)
         Catch oExc As Exception
             MsgBox(oExc.Message)

@@ -48,7 +48,7 @@ Public Class clsMain
     ''' True when strText matches an entry of the "^"-joined list, case ignored: anywhere in the
     ''' text when strPMatch is "1" (pattern), else the whole text (exact).
     ''' </summary>
-    Private Shared Function IsListed(ByVal strText As String, ByVal strList As String, ByVal strPMatch As String) As Boolean
+    Public Shared Function IsListed(ByVal strText As String, ByVal strList As String, ByVal strPMatch As String) As Boolean
         For Each strEntry As String In Split(strList & "", "^")
             strEntry = Trim(strEntry)
             If strEntry = "" Then
