@@ -10,7 +10,6 @@ Public Class BlockingTests
     Public Sub RunBlockEndsAProgramOnTheProgramsListAndCountsTheBlock()
         Dim probe As Process = Nothing
         Dim form = StartWithListedProbe(probe)
-        File.Delete(BlockCountFile)
         Click(form, "Button6")
         Assert.True(probe.WaitForExit(5000))
         Assert.Equal("1," & Today, File.ReadAllText(BlockCountFile))
@@ -65,7 +64,6 @@ Public Class BlockingTests
                       data.Blocked.Add(Listing("games.example"))
                       data.IsShowNotification = True
                   End Sub)
-        File.Delete(BlockCountFile)
         Dim form = StartForm()
         GlobalObjects.RecentChromeUri = "http://games.example/play"
         Click(form, "Button6")

@@ -24,6 +24,8 @@ Public MustInherit Class ProgramTest
             Dim file = Path.Combine(Folder, name)
             m_saved(file) = If(IO.File.Exists(file), IO.File.ReadAllText(file), Nothing)
         Next
+        ' No blocks yet today.
+        File.Delete(BlockCountFile)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
