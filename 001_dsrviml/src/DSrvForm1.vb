@@ -16,7 +16,7 @@ Public Class DSrvForm1
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
 
         Try
-            CheckForUpdates()
+            ReadSettingsAndMessages()
             If oBeldaZoDataLocal.IsBeldaZoEnabled Then
                 If oBeldaZoDataLocal.CheckScheduler() Then 'check scheduler if enabled
                     clsIMLBlocker.Main(oBeldaZoDataLocal, GlobalData.IsFreeVersion, GlobalData.BlockLimit)
@@ -50,8 +50,8 @@ Public Class DSrvForm1
 
     ''' <summary>
     ''' Loads the machine's identity and user, then checks the licence and fetches this computer's
-    ''' settings, each on its own thread; CheckForUpdates hands the settings to the form. Messages
-    ''' left before the start are not acted on.
+    ''' settings, each on its own thread; ReadSettingsAndMessages hands the settings to the form.
+    ''' Messages left before the start are not acted on.
     ''' </summary>
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         dtLastMessage = IO.File.GetLastWriteTime(GlobalSettings.GetMessageFilePath())
@@ -67,7 +67,7 @@ Public Class DSrvForm1
     ''' "useridchanged" load the new user and check its licence and settings, "uninstall" ends the
     ''' program.
     ''' </summary>
-    Public Sub CheckForUpdates()
+    Public Sub ReadSettingsAndMessages()
         CheckForExpiry.lockSettingsData.EnterWriteLock()
         Try
             If CheckForExpiry.IsUpdateDownloaded AndAlso CheckForExpiry.temporaryObj.lockData IsNot Nothing Then
@@ -112,8 +112,8 @@ Public Class DSrvForm1
 
     Private Sub Button6_Click(sender As Object, e As EventArgs) Handles Button6.Click
         Try
+            ReadSettingsAndMessages()
             ' Passes GlobalData.BlockLimit, the value the licence check sets, and shows any error.
-            CheckForUpdates()
             clsIMLBlocker.Main(oBeldaZoDataLocal, GlobalData.IsFreeVersion, GlobalData.BlockLimit)
         Catch oExc As Exception
             MsgBox(oExc.Message)
