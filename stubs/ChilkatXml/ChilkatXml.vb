@@ -2,7 +2,6 @@
 ' that 004_libLANTETRAClient calls, doing the work over System.Xml.
 ' DecompressSubtree takes a node's text as base64 of gzip-compressed XML (the standard encoding
 ' chosen for this stand-in) and replaces it with the elements that XML holds.
-Imports System.Collections.Generic
 Imports System.IO
 Imports System.IO.Compression
 Imports System.Xml
