@@ -1,12 +1,10 @@
 namespace LorroRen.Model
 {
     /// <summary>
-    /// One settings profile of the user, as GetSettingsListComplete lists them.
+    /// One settings profile of the user, as GetSettingsListComplete lists them (ID, FriendlyName,
+    /// Description: the fields of BeldaZo.Model.SettingsData).
     /// </summary>
-    public class SettingItemComplete
+    public class SettingItemComplete : BeldaZo.Model.SettingsData
     {
-        public int ID { get; set; }
-        public string FriendlyName { get; set; }
-        public string Description { get; set; }
     }
 }
