@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using BeldaZo.ViewModel.Admin;
 
 namespace LorroRen.Model
 {
@@ -7,16 +8,6 @@ namespace LorroRen.Model
     /// </summary>
     public class BeldaZoUserDetails
     {
-        public List<SerialDetails> Serials { get; set; }
-
-        public class SerialDetails
-        {
-            public string SerialNumber { get; set; }
-            public string Activations { get; set; }
-            public string DaysLeft { get; set; }
-            public string Product { get; set; }
-            public string SerialStatus { get; set; }
-            public string Used { get; set; }
-        }
+        public List<UserInfoViewModel.Serial> Serials { get; set; }
     }
 }
