@@ -4,18 +4,17 @@ using System.Windows.Controls;
 namespace LorroRen.Views.Admin
 {
     /// <summary>
-    /// A small modal window that asks for one line of text. Prompt returns what was entered, or
-    /// null when the window was cancelled or closed.
+    /// A small modal window that asks for one line of text, masked as its callers ask
+    /// (InputType.Password). Prompt returns what was entered, or null when the window was cancelled
+    /// or closed.
     /// </summary>
     public class PromptDialog : Window
     {
         public enum InputType
         {
-            Text,
             Password
         }
 
-        private readonly TextBox textBox = new TextBox();
         private readonly PasswordBox passwordBox = new PasswordBox();
 
         private PromptDialog(string text, string caption, string defaultValue, InputType inputType)
@@ -25,9 +24,7 @@ namespace LorroRen.Views.Admin
             ResizeMode = ResizeMode.NoResize;
             WindowStartupLocation = WindowStartupLocation.CenterScreen;
 
-            textBox.Text = defaultValue;
             passwordBox.Password = defaultValue;
-            Control input = inputType == InputType.Password ? (Control)passwordBox : textBox;
 
             Button ok = new Button { Content = "OK", IsDefault = true, MinWidth = 75, Margin = new Thickness(0, 10, 5, 0) };
             ok.Click += (sender, e) => DialogResult = true;
@@ -38,10 +35,10 @@ namespace LorroRen.Views.Admin
 
             StackPanel panel = new StackPanel { Margin = new Thickness(10), MinWidth = 300 };
             panel.Children.Add(new TextBlock { Text = text, Margin = new Thickness(0, 0, 0, 5) });
-            panel.Children.Add(input);
+            panel.Children.Add(passwordBox);
             panel.Children.Add(buttons);
             Content = panel;
-            Loaded += (sender, e) => input.Focus();
+            Loaded += (sender, e) => passwordBox.Focus();
         }
 
         public static string Prompt(string text, string caption, string defaultValue, InputType inputType)
@@ -51,7 +48,7 @@ namespace LorroRen.Views.Admin
             {
                 return null;
             }
-            return inputType == InputType.Password ? dialog.passwordBox.Password : dialog.textBox.Text;
+            return dialog.passwordBox.Password;
         }
     }
 }
