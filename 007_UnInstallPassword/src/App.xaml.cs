@@ -1,9 +1,0 @@
-namespace UnInstallPassword
-{
-    /// <summary>
-    /// Interaction logic for App.xaml
-    /// </summary>
-    public partial class App : System.Windows.Application
-    {
-    }
-}
