@@ -7,11 +7,12 @@ cd "$(dirname "$0")/.."
 answers() { (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null; }
 wait_for() { for _ in $(seq 60); do answers "$1" && return 0; sleep 1; done; echo "$2 did not start" >&2; return 1; }
 
-# S3 (s3rver, installed into stubs/S3 by `npm install --prefix stubs/S3`) on port 4568.
+# S3 (moto_server, kept in memory) on port 4568; the cloud API's records point into it, so they start
+# anew with it.
 if ! answers 4568; then
-  mkdir -p stubs/S3/data
-  setsid nohup node stubs/S3/node_modules/s3rver/bin/s3rver.js -a 127.0.0.1 -p 4568 -d stubs/S3/data --silent >/tmp/beldazo-s3rver.log 2>&1 &
-  wait_for 4568 s3rver
+  rm -rf stubs/CloudApi/data
+  setsid nohup moto_server -H 127.0.0.1 -p 4568 >/tmp/beldazo-s3.log 2>&1 &
+  wait_for 4568 moto_server
 fi
 
 # Cloud web API stand-in (stubs/CloudApi) on port 5080, its data in stubs/CloudApi/data.

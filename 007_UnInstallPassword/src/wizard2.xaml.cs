@@ -177,7 +177,7 @@ namespace UnInstallPassword
                     }
 
                     ServicePointManager.SecurityProtocol |= SecurityProtocolType.Tls12;
-                    string myURL = "https://api.service.example/BeldaZoUserWebApi/LoginandRetreiveUser?Appname=BeldaZoWindows&Apikey=YOUR_API_KEY&Username=" + Uri.EscapeDataString(username) + "&Password=" + Uri.EscapeDataString(password);
+                    string myURL = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "https://api.service.example/") + "BeldaZoUserWebApi/LoginandRetreiveUser?Appname=BeldaZoWindows&Apikey=YOUR_API_KEY&Username=" + Uri.EscapeDataString(username) + "&Password=" + Uri.EscapeDataString(password);
                     var wR = System.Net.WebRequest.Create(myURL);
                     var resStream = wR.GetResponse().GetResponseStream();
                     var rTxt = new StreamReader(resStream);
@@ -250,7 +250,7 @@ namespace UnInstallPassword
         {
             try
             {
-                string myURL = "https://api.service.example/BeldaZoSettingsWebApi/RemoveDevice?" +
+                string myURL = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "https://api.service.example/") + "BeldaZoSettingsWebApi/RemoveDevice?" +
                 "Appname=BeldaZoWindows" +
                 "&Apikey=YOUR_API_KEY" +
                 "&Userid=" + UserID.ToString() +

@@ -1,9 +1,11 @@
 // Stand-in for the product's cloud web API, which can't be had here: a small HttpListener server
 // (run under Mono by stubs/start.sh on 127.0.0.1:5080) serving the calls that the client code makes
 // (005 APIWrapper's users, settings and reports calls, 002 MachineUniqueIDs' isSecuredConnection,
-// and the sign-up call AddNewUser that creates the users). Users, devices and settings records are
+// 003's and 007's user, account, settings, device and report calls, v2.1 ones with their JSON
+// wrapper, and the sign-up calls that create the users). Users, devices and settings records are
 // kept in db.json in the data folder (first argument); the settings files themselves lie in S3
-// (s3rver) under each record's XmlFileName. As a licence server it always refuses.
+// (moto_server) under each record's XmlFileName. Mail it would send goes to outbox.txt there.
+// As a licence server it always refuses: no serial is ever held.
 using System;
 using System.Collections.Generic;
 using System.Collections.Specialized;
@@ -23,8 +25,10 @@ namespace CloudApi
 {
     public class Device
     {
+        public int ID;
         public string ComputerID = "";
         public int SettingID = -1;
+        public bool IsActive = true;
     }
 
     public class User
@@ -37,6 +41,9 @@ namespace CloudApi
         public string Language = "";
         public string Product = "H";
         public bool SecuredConnection = true;
+        public string SignupType = "normal";
+        public string CreatedOn = DateTime.Now.ToString("yyyy-MM-dd");
+        public string Version = "";
         public List<Device> Devices = new List<Device>();
         public Dictionary<string, int> FreeHistory = new Dictionary<string, int>();
     }
@@ -54,6 +61,7 @@ namespace CloudApi
     {
         public int LastUserID;
         public int LastSettingID;
+        public int LastDeviceID;
         public List<User> Users = new List<User>();
         public List<Setting> Settings = new List<Setting>();
     }
@@ -61,6 +69,13 @@ namespace CloudApi
     public static class Program
     {
         static NameValueCollection config = ConfigurationManager.AppSettings;
+        // The languages offered (AvailableLanguage): their ids are those that 003 maps the names to.
+        static string[][] languages = {
+            new[] { "1", "English", "en-US" }, new[] { "2", "Hindi", "hi" }, new[] { "3", "Korean", "ko" },
+            new[] { "4", "Japanese", "ja" }, new[] { "5", "Russian", "ru" }, new[] { "6", "Arabic", "ar-AE" },
+            new[] { "7", "Spanish", "es" }, new[] { "8", "Italian", "it" }, new[] { "9", "Bengali", "bn-IN" },
+            new[] { "10", "Portuguese", "pt" }, new[] { "11", "Turkish", "tr" }, new[] { "13", "French", "fr" },
+            new[] { "14", "Chinese", "zh" }, new[] { "15", "German", "de" } };
         static string dataFolder;
         static Db db;
 
@@ -72,8 +87,9 @@ namespace CloudApi
             db = File.Exists(dbFile) ? JsonConvert.DeserializeObject<Db>(File.ReadAllText(dbFile)) : new Db();
             using (AmazonS3Client s3 = S3())
             {
-                if (!s3.ListBuckets().Buckets.Any(b => b.BucketName == config["S3Bucket"]))
-                    s3.PutBucket(config["S3Bucket"]);
+                foreach (string bucket in new[] { config["S3Bucket"], config["S3PhotoBucket"] })
+                    if (!s3.ListBuckets().Buckets.Any(b => b.BucketName == bucket))
+                        s3.PutBucket(bucket);
             }
 
             HttpListener listener = new HttpListener();
@@ -88,9 +104,22 @@ namespace CloudApi
                 {
                     NameValueCollection q = ctx.Request.QueryString;
                     if (ctx.Request.HttpMethod == "POST")
-                        q = HttpUtility.ParseQueryString(new StreamReader(ctx.Request.InputStream).ReadToEnd());
+                    {
+                        // A form body, or the JSON body of the v2.1 calls (003's login sends the user as key1, key2).
+                        string posted = new StreamReader(ctx.Request.InputStream).ReadToEnd();
+                        bool json = (ctx.Request.ContentType ?? "").StartsWith("application/json");
+                        q = HttpUtility.ParseQueryString(json ? "" : posted);
+                        if (json)
+                            foreach (KeyValuePair<string, string> kv in JsonConvert.DeserializeObject<Dictionary<string, string>>(posted))
+                                q[kv.Key == "key1" ? "Username" : kv.Key == "key2" ? "Password" : kv.Key] = kv.Value;
+                    }
                     reply = Handle(ctx.Request.Url.AbsolutePath.Trim('/'), q);
                     File.WriteAllText(dbFile, JsonConvert.SerializeObject(db, Formatting.Indented));
+                }
+                catch (HttpException ex)
+                {
+                    ctx.Response.StatusCode = ex.GetHttpCode();
+                    reply = ex.Message;
                 }
                 catch (Exception ex)
                 {
@@ -117,26 +146,84 @@ namespace CloudApi
             switch (path)
             {
                 case "IMLAdvancedUserSettings/AddNewUser":
+                case "BeldaZoUserWebApi/AddUser":
                     if (user != null || string.IsNullOrEmpty(q["Username"]))
                         return "-1";
-                    user = new User { UserID = ++db.LastUserID, Username = q["Username"].Trim(), Password = q["Password"] ?? "",
-                        FirstName = q["Firstname"] ?? "", LastName = q["Lastname"] ?? "", Language = q["Language"] ?? "", Product = q["Producttype"] ?? "H" };
-                    db.Users.Add(user);
-                    return user.UserID.ToString();
+                    return AddUser(q, q["Producttype"], q["SignUpType"] == "1" ? "facebook" : q["SignUpType"] == "2" ? "gplus" : "normal").UserID.ToString();
                 case "IMLAdvancedUserSettings/isSecuredConnection":
                     return user != null && !user.SecuredConnection ? "false" : "true";
+                case "IMLAdvancedUserSettings/isUserExists":
+                    return user == null ? "null" : JsonConvert.SerializeObject(new { user.SignupType });
+                case "IMLAdvancedUserSettings/ResetPassword":
+                case "BeldaZoUserWebApi/ResetPassword":
+                    if (user == null || user.Password != q["Oldpassword"] || string.IsNullOrEmpty(q["Newpassword"]))
+                        return "Invalid old password";
+                    user.Password = q["Newpassword"];
+                    return "Success";
+                case "IMLAdvancedUserSettings/AvailableLanguage":
+                    return JsonConvert.SerializeObject(languages.Select(l => new { LanguageId = int.Parse(l[0]), Language = l[1], LanguageName = l[1], LanguageCode = l[2] }));
+                case "IMLAdvancedUserSettings/UpdateDefaultLanguage":
+                    if (user == null || !languages.Any(l => l[1] == q["language"]))
+                        throw new HttpException(400, "Failed");
+                    user.Language = q["language"];
+                    return "Success";
+                case "IMLAdvancedUserSettings/UpdateUserLoginWithSocialLogin":
+                    if (user == null || string.IsNullOrEmpty(q["password"]))
+                        return "Failed";
+                    user.Password = q["password"];
+                    user.SignupType = q["signUpType"] == "1" ? "facebook" : "gplus";
+                    return "Success";
+                case "BeldaZoAdvancedSettings/InsertUpdateUserProVer":
+                    if (user == null)
+                        return "Failed";
+                    user.Version = q["Version"] ?? "";
+                    return "Success";
+
+                case "v2.1/isUserSecured":
+                    return V21(user != null && !user.SecuredConnection ? "false" : "true");
+                case "v2.1/LoginAndRetrieveUser":
+                    if (user == null || user.Password != q["Password"])
+                        throw new HttpException(403, "Forbidden");
+                    return V21(Info<BeldaZoUserInfo>(user));
+                case "v2.1/AddNewUser":
+                    if (user != null)
+                        throw new HttpException(409, "This email address is already used with another user. Please enter a different email address.");
+                    if (string.IsNullOrEmpty(q["Username"]) || string.IsNullOrEmpty(q["Password"]))
+                        return V21(null, "Failed to process your request");
+                    return V21(AddUser(q, q["Type"], "normal").UserID.ToString());
+                case "v2.1/ResendVerificationMail":
+                    return V21(user == null ? "User not found" : Mail(user.Username, "Please verify your e-mail address " + user.Username + "."));
 
                 case "BeldaZoUserWebApi/LoginandRetreiveUser":
                     if (user == null || user.Password != q["Password"])
                         return "Invalid password";
                     AddDevice(user, q["Devicename"]);
-                    return JsonConvert.SerializeObject(new BeldaZoUserInfo { UserID = user.UserID, Username = user.Username, Email = user.Username,
-                        FirstName = user.FirstName, LastName = user.LastName, Language = user.Language, Product = user.Product, Status = "OK" });
+                    return JsonConvert.SerializeObject(Info<BeldaZoUserInfo>(user));
+                case "BeldaZoUserWebApi/RetreiveUserInfo":
+                    if (user == null)
+                        return "User not found";
+                    BeldaZoUserInfoEx info = Info<BeldaZoUserInfoEx>(user);
+                    info.UserPassword = user.Password;
+                    info.CreatedOn = user.CreatedOn;
+                    info.Used = user.Devices.Count(d => d.IsActive).ToString();
+                    return JsonConvert.SerializeObject(info);
+                case "BeldaZoUserWebApi/RetrieveUserDetails":
+                    return JsonConvert.SerializeObject(new { Serials = new object[0] });
+                case "BeldaZoUserWebApi/ActivateSerial":
+                    return "Invalid serial number";
+                case "BeldaZoUserWebApi/RetrievePassword":
+                    return user == null ? "User not found" : Mail(user.Username, "Your password is " + user.Password);
                 case "BeldaZoUserWebApi/ActivateDevice":
                     if (user == null || string.IsNullOrEmpty(q["Computername"]))
                         return "Failed";
-                    AddDevice(user, q["Computername"]);
+                    AddDevice(user, q["Computername"]).IsActive = true;
                     return "Success";
+                case "BeldaZoUserWebApi/ActivateDevices":
+                case "BeldaZoUserWebApi/DeActivateDevices":
+                    string[] ids = (q["devices"] ?? "").Split(',');
+                    List<Device> listed = user == null ? new List<Device>() : user.Devices.Where(d => ids.Contains(d.ID.ToString())).ToList();
+                    listed.ForEach(d => d.IsActive = path.EndsWith("/ActivateDevices"));
+                    return listed.Count > 0 ? "Success" : "Failed";
 
                 case "BeldaZoSettingsWebApi/IsLicenseValid":
                     return "License not valid";
@@ -149,7 +236,7 @@ namespace CloudApi
                     return JsonConvert.SerializeObject(new { versionStr = config["LatestVersion"], downloadURL = config["LatestVersionURL"] });
                 case "BeldaZoSettingsWebApi/GetAmazonCredentials":
                     return JsonConvert.SerializeObject(new { accessKey = config["S3AccessKey"], secretKey = config["S3SecretKey"],
-                        serviceURL = config["S3ServiceURL"], bucketName = config["S3Bucket"] });
+                        serviceURL = config["S3ServiceURL"], bucketName = config["S3Bucket"], photoBucketName = config["S3PhotoBucket"] });
                 case "BeldaZoSettingsWebApi/UpdateFreeVersionHistory":
                     if (user == null)
                         return "Failed";
@@ -163,9 +250,7 @@ namespace CloudApi
                 case "BeldaZoSettingsWebApi/SendFreeHistory":
                     if (user == null)
                         return "Failed";
-                    File.AppendAllText(Path.Combine(dataFolder, "outbox.txt"), DateTime.Now + " to " + q["Email"] + ": "
-                        + string.Join(", ", user.FreeHistory.Select(kv => kv.Key + " " + kv.Value)) + Environment.NewLine);
-                    return "Success";
+                    return Mail(q["Email"], string.Join(", ", user.FreeHistory.Select(kv => kv.Key + " " + kv.Value)));
 
                 case "BeldaZoSettingsWebApi/GetSettingsObject":
                     return Json(db.Settings.FirstOrDefault(s => user != null && s.UserID == user.UserID && s.SettingID.ToString() == q["Settingid"]));
@@ -204,12 +289,39 @@ namespace CloudApi
             return null;
         }
 
+        static User AddUser(NameValueCollection q, string product, string signupType)
+        {
+            User user = new User { UserID = ++db.LastUserID, Username = q["Username"].Trim(), Password = q["Password"] ?? "", FirstName = q["Firstname"] ?? "",
+                LastName = q["Lastname"] ?? "", Language = q["Language"] ?? "", Product = product ?? "H", SignupType = signupType };
+            db.Users.Add(user);
+            return user;
+        }
+
+        static T Info<T>(User user) where T : BeldaZoUserInfo, new()
+        {
+            return new T { UserID = user.UserID, Username = user.Username, Email = user.Username, FirstName = user.FirstName,
+                LastName = user.LastName, Language = user.Language, Product = user.Product, Status = "OK" };
+        }
+
+        // The answer of a v2.1 call: its content, or the error that the caller reads.
+        static string V21(object content, string error = null)
+        {
+            return JsonConvert.SerializeObject(new { responseStatus = new { status = error == null ? "Success" : "Failed",
+                statusCode = error == null ? "200" : "400", errorDescription = error }, responseContent = content });
+        }
+
+        static string Mail(string to, string text)
+        {
+            File.AppendAllText(Path.Combine(dataFolder, "outbox.txt"), DateTime.Now + " to " + to + ": " + text + Environment.NewLine);
+            return "Success";
+        }
+
         static Device AddDevice(User user, string computerID)
         {
             Device device = user.Devices.FirstOrDefault(d => d.ComputerID == computerID);
             if (device == null && !string.IsNullOrEmpty(computerID))
             {
-                device = new Device { ComputerID = computerID };
+                device = new Device { ID = ++db.LastDeviceID, ComputerID = computerID };
                 user.Devices.Add(device);
             }
             return device;

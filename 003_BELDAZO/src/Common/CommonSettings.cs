@@ -43,12 +43,12 @@ namespace BeldaZo.Common
 
         public static List<SettingItemComplete> m_SettingsList;
 
-        public static string SettingsBaseURI = "https://api.contentlock.example/BeldaZoSettingsWebApi/";
-        public static string UserBaseURI = "https://api.contentlock.example/BeldaZoUserWebApi/";
-        public static string ReportBaseURI = "https://api.contentlock.example/BeldaZoReportWebApi/";
-        public static string AdvancedBaseUrl = "https://api.contentlock.example/BeldaZoAdvancedSettings/";
-        public static string AdvancedUserBaseUrl = "https://api.contentlock.example/IMLAdvancedUserSettings/";
-        public static string NewVersionBaseUrl = "http://apibeta.contentlock.example/v2.1/";
+        public static string SettingsBaseURI = (GlobalSettings.ApiURLSetting ?? "https://api.contentlock.example/") + "BeldaZoSettingsWebApi/";
+        public static string UserBaseURI = (GlobalSettings.ApiURLSetting ?? "https://api.contentlock.example/") + "BeldaZoUserWebApi/";
+        public static string ReportBaseURI = (GlobalSettings.ApiURLSetting ?? "https://api.contentlock.example/") + "BeldaZoReportWebApi/";
+        public static string AdvancedBaseUrl = (GlobalSettings.ApiURLSetting ?? "https://api.contentlock.example/") + "BeldaZoAdvancedSettings/";
+        public static string AdvancedUserBaseUrl = (GlobalSettings.ApiURLSetting ?? "https://api.contentlock.example/") + "IMLAdvancedUserSettings/";
+        public static string NewVersionBaseUrl = (GlobalSettings.ApiURLSetting ?? "http://apibeta.contentlock.example/") + "v2.1/";
 
         public static string WhichPopUp;
         #region "Version Compatibility"

@@ -901,7 +901,7 @@ namespace BeldaZo.ViewModel.Admin
                 {
                     name = "BeldaZo Enterprise";
                 }
-                ProductType = "BeldaZo";
+                ProductType = string.IsNullOrEmpty(name) ? "None" : name;
                 SerialNumber = string.IsNullOrEmpty(user.serial) ? "None" : user.serial;
             }
             catch(Exception error)

@@ -168,7 +168,7 @@ namespace BeldaZo.Views.Admin
         {
             try
             {
-                string strRequest = string.Format("https://api.vendor.example/BeldaZoSettingsWebApi/RemoveDevice?Appname=YOUR_APP_NAME&Apikey=YOUR_API_KEY&Userid={0}&ComputerID={1}", UserID, Uri.EscapeDataString(ComputerID ?? string.Empty));
+                string strRequest = string.Format((BeldaZoTree.GlobalSettings.ApiURLSetting ?? "https://api.vendor.example/") + "BeldaZoSettingsWebApi/RemoveDevice?Appname=YOUR_APP_NAME&Apikey=YOUR_API_KEY&Userid={0}&ComputerID={1}", UserID, Uri.EscapeDataString(ComputerID ?? string.Empty));
                 HttpWebRequest webrequest = (HttpWebRequest)WebRequest.Create(strRequest);
                 StreamReader streamreader = new StreamReader(webrequest.GetResponse().GetResponseStream());
                 string Result = streamreader.ReadToEnd();
@@ -210,7 +210,7 @@ namespace BeldaZo.Views.Admin
                 {
                     string email = Email;
                 }
-                string strRequest = "https://api.vendor.example/BeldaZoUserWebApi/LoginandRetreiveUser?Appname=YOUR_APP_NAME&Apikey=YOUR_API_KEY&Username=" + Uri.EscapeDataString(Email ?? string.Empty) + "&Password=" + Uri.EscapeDataString(UserPassword ?? string.Empty);
+                string strRequest = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "https://api.vendor.example/") + "BeldaZoUserWebApi/LoginandRetreiveUser?Appname=YOUR_APP_NAME&Apikey=YOUR_API_KEY&Username=" + Uri.EscapeDataString(Email ?? string.Empty) + "&Password=" + Uri.EscapeDataString(UserPassword ?? string.Empty);
                 HttpWebRequest webrequest = (HttpWebRequest)WebRequest.Create(strRequest);
                 StreamReader streamreader = new StreamReader(webrequest.GetResponse().GetResponseStream());
                 string Result = streamreader.ReadToEnd();

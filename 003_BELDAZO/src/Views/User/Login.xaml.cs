@@ -212,7 +212,7 @@ namespace BeldaZo.Views.User
                     {
                         if ((string)blogObject.responseContent == "false")
                         {
-                            CommonSettings.NewVersionBaseUrl = "https://apibeta.vendor.example/v2.1/";
+                            CommonSettings.NewVersionBaseUrl = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "https://apibeta.vendor.example/") + "v2.1/";
                         }
                     }
                 }

@@ -438,7 +438,7 @@ namespace BeldaZo.Views.User
                     if (obj != null && obj.userID > 0)
                     {
                         LoadSettings();
-                        string Url = "http://api.contentfilter.example/BeldaZoAdvancedSettings/CreateNewLanguageSettings?appname=" + CommonSettings.ApplicationName + "&apikey=" + CommonSettings.Apikey + "&Userid=" + obj.userID + "&Devicename=" + CommonSettings.AuthInfo.ComputerID + "&Friendlyname=" + CommonSettings.Devicename + "&Createnew=true&Settingidtocopy=" + LanguageId + "&Newname=BeldaZo Default&Newdesc=Standard settings for BeldaZo&Platform=1&LanguageCode=" + LanguageName;
+                        string Url = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "http://api.contentfilter.example/") + "BeldaZoAdvancedSettings/CreateNewLanguageSettings?appname=" + CommonSettings.ApplicationName + "&apikey=" + CommonSettings.Apikey + "&Userid=" + obj.userID + "&Devicename=" + CommonSettings.AuthInfo.ComputerID + "&Friendlyname=" + CommonSettings.Devicename + "&Createnew=true&Settingidtocopy=" + LanguageId + "&Newname=BeldaZo Default&Newdesc=Standard settings for BeldaZo&Platform=1&LanguageCode=" + LanguageName;
                         HttpWebRequest request = (HttpWebRequest)WebRequest.Create(Url);
                         WebResponse response = request.GetResponse();
 

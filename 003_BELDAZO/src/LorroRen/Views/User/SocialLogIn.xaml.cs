@@ -357,7 +357,7 @@ namespace LorroRen.Views.User
         {
             try
             {
-                String Url = "http://api.service.example/IMLAdvancedUserSettings/isUserExists" + "?Appname=" + "BeldaZoWindows" + "&Apikey=" + CommonSettings.ApiKey + "&Username=" + EmailId;
+                String Url = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "http://api.service.example/") + "IMLAdvancedUserSettings/isUserExists" + "?Appname=" + "BeldaZoWindows" + "&Apikey=" + CommonSettings.ApiKey + "&Username=" + EmailId;
                 WebRequest myrequest1 = WebRequest.Create(Url);
                 WebResponse myResponse1 = myrequest1.GetResponse();
                 StreamReader sr = new StreamReader(myResponse1.GetResponseStream());
@@ -379,7 +379,7 @@ namespace LorroRen.Views.User
         {
             try
             {
-                string Url = "http://api.service.example/IMLAdvancedUserSettings/AddNewUser" + "?Appname=" + "BeldaZoWindows" + "&Apikey=" + CommonSettings.ApiKey + "&Username=" + EmailId + "&Password=" + Password + "&Firstname=" + FirstName + "&Lastname=" + LastName + "&Language=" + LanguageName + "&Producttype=H" + "&SignUpType=" + Type;
+                string Url = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "http://api.service.example/") + "IMLAdvancedUserSettings/AddNewUser" + "?Appname=" + "BeldaZoWindows" + "&Apikey=" + CommonSettings.ApiKey + "&Username=" + EmailId + "&Password=" + Password + "&Firstname=" + FirstName + "&Lastname=" + LastName + "&Language=" + LanguageName + "&Producttype=H" + "&SignUpType=" + Type;
                 WebRequest myrequest1 = WebRequest.Create(Url);
                 WebResponse myResponse1 = myrequest1.GetResponse();
                 StreamReader sr = new StreamReader(myResponse1.GetResponseStream());
@@ -431,7 +431,7 @@ namespace LorroRen.Views.User
                     MessageWindow messagess = new MessageWindow(LorroRen.Resources.Cannot_get_the_device_friendly);
                     messagess.ShowDialog();
                 }
-                String Url = "http://api.service.example/BeldaZoUserWebApi/LoginandRetreiveUser" + "?Appname=" + "BeldaZoWindows" + "&Apikey=" + CommonSettings.Apikey + "&Username=" + email + "&Password=" + pwd;
+                String Url = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "http://api.service.example/") + "BeldaZoUserWebApi/LoginandRetreiveUser" + "?Appname=" + "BeldaZoWindows" + "&Apikey=" + CommonSettings.Apikey + "&Username=" + email + "&Password=" + pwd;
                 WebRequest myrequest = WebRequest.Create(Url);
                 WebResponse myResponse = myrequest.GetResponse();
                 StreamReader sr = new StreamReader(myResponse.GetResponseStream());
@@ -446,7 +446,7 @@ namespace LorroRen.Views.User
                 if (BeldaZoUserInfo != null && BeldaZoUserInfo.userID > 0)
                 {
                     LoadSettings();
-                    String Url1 = "http://api.service.example/BeldaZoAdvancedSettings/CreateNewLanguageSettings" + "?appname=" + CommonSettings.ApplicationName + "&apikey=" + CommonSettings.Apikey + "&Userid=" + BeldaZoUserInfo.userID + "&Devicename=" + CommonSettings.AuthInfo.ComputerID + "&Friendlyname=" + CommonSettings.Devicename + "&Createnew=true&Settingidtocopy=" + LanguageId + "&Newname=BeldaZo Default&Newdesc=Standard settings for BeldaZo" + "&Platform=1&LanguageCode=" + LanguageName;
+                    String Url1 = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "http://api.service.example/") + "BeldaZoAdvancedSettings/CreateNewLanguageSettings" + "?appname=" + CommonSettings.ApplicationName + "&apikey=" + CommonSettings.Apikey + "&Userid=" + BeldaZoUserInfo.userID + "&Devicename=" + CommonSettings.AuthInfo.ComputerID + "&Friendlyname=" + CommonSettings.Devicename + "&Createnew=true&Settingidtocopy=" + LanguageId + "&Newname=BeldaZo Default&Newdesc=Standard settings for BeldaZo" + "&Platform=1&LanguageCode=" + LanguageName;
                     WebRequest myrequest1 = WebRequest.Create(Url1);
                     WebResponse myResponse1 = myrequest1.GetResponse();
                     StreamReader sr1 = new StreamReader(myResponse1.GetResponseStream());
@@ -549,7 +549,7 @@ namespace LorroRen.Views.User
                     MessageBoxResult result = MessageBox.Show("Do you want to Integrate " + SocialNetwork + " account to BeldaZo?", "Confirmation", MessageBoxButton.YesNo, MessageBoxImage.Question);
                     if (result == MessageBoxResult.Yes)
                     {
-                        String Url = "http://api.service.example/IMLAdvancedUserSettings/UpdateUserLoginWithSocialLogin" + "?Apikey=" + CommonSettings.ApiKey + "&Appname=" + "BeldaZoWindows" + "&username=" + Email + "&password=" + Password + "&signUpType=" + SocialType;
+                        String Url = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "http://api.service.example/") + "IMLAdvancedUserSettings/UpdateUserLoginWithSocialLogin" + "?Apikey=" + CommonSettings.ApiKey + "&Appname=" + "BeldaZoWindows" + "&username=" + Email + "&password=" + Password + "&signUpType=" + SocialType;
                         WebRequest myrequest = WebRequest.Create(Url);
                         WebResponse myResponse = myrequest.GetResponse();
                         StreamReader sr = new StreamReader(myResponse.GetResponseStream());
@@ -572,7 +572,7 @@ namespace LorroRen.Views.User
                     MessageBoxResult result = MessageBox.Show("Do you want to Integrate " + SocialNetwork + " account to BeldaZo?", "Confirmation", MessageBoxButton.YesNo, MessageBoxImage.Question);
                     if (result == MessageBoxResult.Yes)
                     {
-                        String Url = "http://api.service.example/IMLAdvancedUserSettings/UpdateUserLoginWithSocialLogin" + "?Apikey=" + CommonSettings.ApiKey + "&Appname=" + "BeldaZoWindows" + "&username=" + Email + "&password=" + Password + "&signUpType=" + SocialType;
+                        String Url = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "http://api.service.example/") + "IMLAdvancedUserSettings/UpdateUserLoginWithSocialLogin" + "?Apikey=" + CommonSettings.ApiKey + "&Appname=" + "BeldaZoWindows" + "&username=" + Email + "&password=" + Password + "&signUpType=" + SocialType;
                         WebRequest myrequest = WebRequest.Create(Url);
                         WebResponse myResponse = myrequest.GetResponse();
                         StreamReader sr = new StreamReader(myResponse.GetResponseStream());
@@ -595,7 +595,7 @@ namespace LorroRen.Views.User
                     MessageBoxResult result = MessageBox.Show("Do you want to Integrate " + SocialNetwork + " account to BeldaZo?", "Confirmation", MessageBoxButton.YesNo, MessageBoxImage.Question);
                     if (result == MessageBoxResult.Yes)
                     {
-                        String Url = "http://api.service.example/IMLAdvancedUserSettings/UpdateUserLoginWithSocialLogin" + "?Apikey=" + CommonSettings.ApiKey + "&Appname=" + "BeldaZoWindows" + "&username=" + Email + "&password=" + Password + "&signUpType=" + SocialType;
+                        String Url = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "http://api.service.example/") + "IMLAdvancedUserSettings/UpdateUserLoginWithSocialLogin" + "?Apikey=" + CommonSettings.ApiKey + "&Appname=" + "BeldaZoWindows" + "&username=" + Email + "&password=" + Password + "&signUpType=" + SocialType;
                         WebRequest myrequest = WebRequest.Create(Url);
                         WebResponse myResponse = myrequest.GetResponse();
                         StreamReader sr = new StreamReader(myResponse.GetResponseStream());
@@ -685,7 +685,7 @@ namespace LorroRen.Views.User
         {
             try
             {
-                String BaseUrl = "http://api.service.example/IMLAdvancedUserSettings/";
+                String BaseUrl = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "http://api.service.example/") + "IMLAdvancedUserSettings/";
                 String ApiName = "isSecuredConnection";
                 String ApplicationName = CommonSettings.ApplicationName;
                 String Apikey = CommonSettings.ApiKey;
@@ -696,11 +696,11 @@ namespace LorroRen.Views.User
                 string results = sr.ReadToEnd();
                 if (results == "false")
                 {
-                    CommonSettings.SettingsBaseURI = "http://api.service.example/BeldaZoSettingsWebApi/";
-                    CommonSettings.UserBaseURI = "http://api.service.example/BeldaZoUserWebApi/";
-                    CommonSettings.ReportBaseURI = "http://api.service.example/BeldaZoReportWebApi/";
-                    CommonSettings.AdvancedBaseUrl = "http://api.service.example/BeldaZoAdvancedSettings/";
-                    CommonSettings.AdvancedUserBaseUrl = "http://api.service.example/IMLAdvancedUserSettings/";
+                    CommonSettings.SettingsBaseURI = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "http://api.service.example/") + "BeldaZoSettingsWebApi/";
+                    CommonSettings.UserBaseURI = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "http://api.service.example/") + "BeldaZoUserWebApi/";
+                    CommonSettings.ReportBaseURI = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "http://api.service.example/") + "BeldaZoReportWebApi/";
+                    CommonSettings.AdvancedBaseUrl = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "http://api.service.example/") + "BeldaZoAdvancedSettings/";
+                    CommonSettings.AdvancedUserBaseUrl = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "http://api.service.example/") + "IMLAdvancedUserSettings/";
                 }
             }
             catch (Exception ex)
