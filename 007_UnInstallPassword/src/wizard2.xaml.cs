@@ -35,8 +35,31 @@ namespace UnInstallPassword
 
         #region UIEVENTS SECTION
 
+        /// <summary>
+        /// sends the password reminder for the user name in the box
+        /// </summary>
         private void ForgetPassword_Click(object sender, System.Windows.RoutedEventArgs e)
         {
+            try
+            {
+                string username = this.txtuser.Text;
+                if (string.IsNullOrEmpty(username))
+                {
+                    MessageWindow msgWindow = new MessageWindow("Enter valid user name");
+                    msgWindow.ShowDialog();
+                    return;
+                }
+
+                string myURL = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "https://api.service.example/") + "BeldaZoUserWebApi/RetrievePassword?Appname=BeldaZoWindows&Apikey=YOUR_API_KEY&Username=" + Uri.EscapeDataString(username);
+                var output = new StreamReader(System.Net.WebRequest.Create(myURL).GetResponse().GetResponseStream()).ReadToEnd();
+
+                MessageWindow message = new MessageWindow(output == "Success" ? LorroRen.Resources.Your_password_is_sent_to_your_ + username : output);
+                message.ShowDialog();
+            }
+            catch (Exception ex)
+            {
+                System.Windows.MessageBox.Show(ex.Message);
+            }
         }
 
         private void Next_Click(object sender, System.Windows.RoutedEventArgs e)

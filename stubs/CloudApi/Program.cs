@@ -29,6 +29,9 @@ namespace CloudApi
         public string ComputerID = "";
         public int SettingID = -1;
         public bool IsActive = true;
+        public string FriendlyName = "";
+        public string CreatedOn = DateTime.Now.ToString("yyyy-MM-dd");
+        public string Photo = "";
     }
 
     public class User
@@ -44,6 +47,7 @@ namespace CloudApi
         public string SignupType = "normal";
         public string CreatedOn = DateTime.Now.ToString("yyyy-MM-dd");
         public string Version = "";
+        public int EmailOption;
         public List<Device> Devices = new List<Device>();
         public Dictionary<string, int> FreeHistory = new Dictionary<string, int>();
     }
@@ -55,6 +59,7 @@ namespace CloudApi
         public string FriendlyName = "";
         public string Description = "";
         public string XmlFileName = "";
+        public string Language = "English";
     }
 
     public class Db
@@ -91,6 +96,10 @@ namespace CloudApi
                     if (!s3.ListBuckets().Buckets.Any(b => b.BucketName == bucket))
                         s3.PutBucket(bucket);
             }
+            // One default profile per language, under user 0 with the language's id, that new profiles copy.
+            db.LastSettingID = Math.Max(db.LastSettingID, languages.Max(l => int.Parse(l[0])));
+            foreach (string[] l in languages.Where(l => !db.Settings.Any(s => s.UserID == 0 && s.SettingID.ToString() == l[0])))
+                db.Settings.Add(NewSetting(0, int.Parse(l[0]), null, l[1] + " default", "Standard settings for BeldaZo", l[1]));
 
             HttpListener listener = new HttpListener();
             listener.Prefixes.Add(config["Prefix"]);
@@ -253,10 +262,81 @@ namespace CloudApi
                     return Mail(q["Email"], string.Join(", ", user.FreeHistory.Select(kv => kv.Key + " " + kv.Value)));
 
                 case "BeldaZoSettingsWebApi/GetSettingsObject":
-                    return Json(db.Settings.FirstOrDefault(s => user != null && s.UserID == user.UserID && s.SettingID.ToString() == q["Settingid"]));
+                    int owner = q["Userid"] == "0" ? 0 : user != null ? user.UserID : -1;
+                    return Json(db.Settings.FirstOrDefault(s => s.UserID == owner && s.SettingID.ToString() == q["Settingid"]));
+                case "BeldaZoSettingsWebApi/GetSettingsListComplete":
+                    return JsonConvert.SerializeObject(db.Settings.Where(s => user != null && s.UserID == user.UserID)
+                        .Select(s => new { ID = s.SettingID, s.FriendlyName, s.Description }));
+                case "BeldaZoSettingsWebApi/AssignSettingToDevice":
+                    Setting assigned = db.Settings.FirstOrDefault(s => user != null && s.UserID == user.UserID && s.SettingID.ToString() == q["Settingid"]);
+                    if (assigned == null || string.IsNullOrEmpty(q["Devicename"]))
+                        return "Failed";
+                    Device target = AddDevice(user, q["Devicename"]);
+                    target.SettingID = assigned.SettingID;
+                    target.FriendlyName = q["Friendlyname"] ?? target.FriendlyName;
+                    return "Success";
+                case "BeldaZoSettingsWebApi/RemoveSetting":
+                    Setting removed = db.Settings.FirstOrDefault(s => user != null && s.UserID == user.UserID && s.SettingID.ToString() == q["Settingid"]);
+                    if (removed == null)
+                        return "Settings not found";
+                    db.Settings.Remove(removed);
+                    user.Devices.Where(d => d.SettingID == removed.SettingID).ToList().ForEach(d => d.SettingID = -1);
+                    using (AmazonS3Client s3 = S3())
+                        s3.DeleteObject(config["S3Bucket"], removed.XmlFileName);
+                    return "Success";
+                case "BeldaZoAdvancedSettings/CopyLanguageSetting":
+                    Setting copied = db.Settings.FirstOrDefault(s => s.UserID.ToString() == q["SettingUserid"] && s.SettingID.ToString() == q["Settingid"]);
+                    if (user == null || copied == null || (copied.UserID != 0 && copied.UserID != user.UserID))
+                        return "Failed";
+                    db.Settings.Add(NewSetting(user.UserID, ++db.LastSettingID, copied, q["Settingsname"], q["Description"], q["languageCode"]));
+                    return "Success";
+                case "BeldaZoAdvancedSettings/GetSettingsLanguage":
+                    Setting ofLanguage = db.Settings.FirstOrDefault(s => s.SettingID.ToString() == q["SettingsId"]);
+                    return ofLanguage == null ? null : ofLanguage.Language;
+
+                case "BeldaZoSettingsWebApi/GetDevicesForUser":
+                    string search = q["Searchstr"] ?? "";
+                    return JsonConvert.SerializeObject((user == null ? new List<Device>() : user.Devices)
+                        .Where(d => d.FriendlyName.IndexOf(search, StringComparison.OrdinalIgnoreCase) >= 0 || d.ComputerID.IndexOf(search, StringComparison.OrdinalIgnoreCase) >= 0)
+                        .Where(d => q["Activefilter"] == "1" ? d.IsActive : q["Activefilter"] == "2" ? !d.IsActive : q["Activefilter"] != "4")
+                        .Select(d => new { ID = d.ID.ToString(), user.UserID, DeviceName = d.ComputerID, d.FriendlyName, d.CreatedOn, DeviceType = "Windows",
+                            IsActive = d.IsActive ? "Yes" : "No", d.Photo, SettingsName = SettingOf(user, d.ComputerID) == null ? "" : SettingOf(user, d.ComputerID).FriendlyName }));
+                case "BeldaZoSettingsWebApi/UpdateDevice":
+                    User holder = db.Users.FirstOrDefault(u => u.Devices.Any(d => d.ID.ToString() == q["Deviceid"]));
+                    if (holder == null)
+                        return "Failed";
+                    Device updated = holder.Devices.First(d => d.ID.ToString() == q["Deviceid"]);
+                    updated.FriendlyName = string.IsNullOrEmpty(q["Devicename"]) ? updated.FriendlyName : q["Devicename"];
+                    updated.Photo = string.IsNullOrEmpty(q["Photourl"]) ? updated.Photo : q["Photourl"];
+                    if (db.Settings.Any(s => s.UserID == holder.UserID && s.SettingID.ToString() == q["Settingid"]))
+                        updated.SettingID = int.Parse(q["Settingid"]);
+                    return "Success";
+                case "BeldaZoSettingsWebApi/RemoveDevice":
+                    return user != null && user.Devices.RemoveAll(d => d.ComputerID == q["ComputerID"]) > 0 ? "Success" : "Failed";
+                case "BeldaZoSettingsWebApi/GetDailyEmailoption":
+                    return user == null ? "Failed" : user.EmailOption.ToString();
+                case "BeldaZoSettingsWebApi/UpdateDailyEmailoption":
+                    int option;
+                    if (user == null || !int.TryParse(q["Sendoption"], out option))
+                        return "Failed";
+                    user.EmailOption = option;
+                    return "Success";
+                case "BeldaZoSettingsWebApi/FetchFreehistory":
+                    if (user == null)
+                        return "Failed";
+                    Func<string, int> count = key => user.FreeHistory.ContainsKey(key) ? user.FreeHistory[key] : 0;
+                    return JsonConvert.SerializeObject(new { UrlVisited = count("UrlsVisited"), UrlBlocked = count("UrlsBlocked"), CategoryBlocked = count("CategoriesBlocked"),
+                        AppsBlocked = count("AppsBlocked"), CallLog = count("CallLog"), SMSLog = count("SMSLog"), GeoLocation = count("GeoLocation"), user.UserID });
+                case "BeldaZoSettingsWebApi/CompareVersions":
+                    return "New";
+                case "BeldaZoSettingsWebApi/getCurrentexeVersionInfo":
+                    return config["LatestVersionSize"];
+                case "BeldaZoSettingsWebApi/sendFileUrli":
+                    return "url=" + Uri.EscapeDataString(config["LatestVersionURL"]) + "&version=" + Uri.EscapeDataString(config["LatestVersion"]);
                 case "BeldaZoSettingsWebApi/GetSettingsFile":
                     return Json(SettingOf(user, q["Computerid"]) ?? db.Settings.FirstOrDefault(s => user != null && s.UserID == user.UserID));
                 case "BeldaZoSettingsWebApi/MakeandReturnDefaultSetting":
+                case "BeldaZoAdvancedSettings/CreateNewLanguageSettings":
                     return Json(user == null ? null : MakeDefault(user, q));
                 case "BeldaZoSettingsWebApi/MakeDefaultforThisComputer":
                     Setting named = db.Settings.FirstOrDefault(s => user != null && s.UserID == user.UserID && s.FriendlyName == q["SettingName"]);
@@ -334,35 +414,46 @@ namespace CloudApi
         }
 
         // The computer's settings; with Createnew=True, or when the user has none, a new record
-        // (copied from Settingidtocopy, else empty settings) that becomes the computer's.
+        // (copied from Settingidtocopy, the user's own or a language default, else empty settings)
+        // that becomes the computer's, under its Friendlyname.
         static Setting MakeDefault(User user, NameValueCollection q)
         {
             bool createNew = string.Equals(q["Createnew"], "True", StringComparison.OrdinalIgnoreCase);
             Setting setting = createNew ? null : SettingOf(user, q["Devicename"]) ?? db.Settings.FirstOrDefault(s => s.UserID == user.UserID);
             if (setting == null)
             {
-                Setting source = db.Settings.FirstOrDefault(s => s.UserID == user.UserID && s.SettingID.ToString() == q["Settingidtocopy"]);
-                setting = new Setting { UserID = user.UserID, SettingID = ++db.LastSettingID,
-                    FriendlyName = string.IsNullOrEmpty(q["Newname"]) ? "Default" : q["Newname"], Description = q["Newdesc"] ?? "" };
-                setting.XmlFileName = "settings/" + user.UserID + "/" + setting.SettingID + ".xml";
-                using (AmazonS3Client s3 = S3())
-                {
-                    if (source != null)
-                        s3.CopyObject(config["S3Bucket"], source.XmlFileName, config["S3Bucket"], setting.XmlFileName);
-                    else
-                    {
-                        BeldaZoData empty = new BeldaZoData();
-                        MemoryStream ms = new MemoryStream();
-                        BeldaZoData.SaveToXMLData(ref empty, ref ms);
-                        s3.PutObject(new PutObjectRequest { BucketName = config["S3Bucket"], Key = setting.XmlFileName,
-                            InputStream = new MemoryStream(ms.ToArray()), UseChunkEncoding = false });
-                    }
-                }
+                Setting source = db.Settings.FirstOrDefault(s => (s.UserID == user.UserID || s.UserID == 0) && s.SettingID.ToString() == q["Settingidtocopy"]);
+                setting = NewSetting(user.UserID, ++db.LastSettingID, source, string.IsNullOrEmpty(q["Newname"]) ? "Default" : q["Newname"], q["Newdesc"], q["LanguageCode"]);
                 db.Settings.Add(setting);
             }
             Device device = AddDevice(user, q["Devicename"]);
             if (device != null)
+            {
                 device.SettingID = setting.SettingID;
+                device.FriendlyName = string.IsNullOrEmpty(q["Friendlyname"]) ? device.FriendlyName : q["Friendlyname"];
+            }
+            return setting;
+        }
+
+        // A settings record with its file in S3: a copy of the source's file, else empty settings.
+        static Setting NewSetting(int userID, int settingID, Setting source, string name, string description, string language)
+        {
+            Setting setting = new Setting { UserID = userID, SettingID = settingID, FriendlyName = name ?? "", Description = description ?? "",
+                XmlFileName = "settings/" + userID + "/" + settingID + ".xml" };
+            setting.Language = languages.Any(l => l[1] == language) ? language : source != null ? source.Language : "English";
+            using (AmazonS3Client s3 = S3())
+            {
+                if (source != null)
+                    s3.CopyObject(config["S3Bucket"], source.XmlFileName, config["S3Bucket"], setting.XmlFileName);
+                else
+                {
+                    BeldaZoData empty = new BeldaZoData();
+                    MemoryStream ms = new MemoryStream();
+                    BeldaZoData.SaveToXMLData(ref empty, ref ms);
+                    s3.PutObject(new PutObjectRequest { BucketName = config["S3Bucket"], Key = setting.XmlFileName,
+                        InputStream = new MemoryStream(ms.ToArray()), UseChunkEncoding = false });
+                }
+            }
             return setting;
         }
 

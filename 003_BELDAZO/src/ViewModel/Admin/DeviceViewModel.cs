@@ -607,7 +607,7 @@ namespace BeldaZo.ViewModel.Admin
                         objdevice.IsActiveField = DeviceList[i].IsActiveField;
                         objdevice.PhotoField = DeviceList[i].PhotoField;
                         objdevice.SettingsNameField = DeviceList[i].SettingsNameField;
-                        objdevice.SettingsNameField = DeviceList[i].SettingsNameField;
+                        objdevice.ComputerNameField = DeviceList[i].ComputerNameField;
                         objdevice.userID = DeviceList[i].userID;
                         objdevice.DivCheck = true;
                         lstDevice.Add(objdevice);
@@ -628,7 +628,7 @@ namespace BeldaZo.ViewModel.Admin
                         objdevice.IsActiveField = DeviceList[i].IsActiveField;
                         objdevice.PhotoField = DeviceList[i].PhotoField;
                         objdevice.SettingsNameField = DeviceList[i].SettingsNameField;
-                        objdevice.SettingsNameField = DeviceList[i].SettingsNameField;
+                        objdevice.ComputerNameField = DeviceList[i].ComputerNameField;
                         objdevice.userID = DeviceList[i].userID;
                         objdevice.DivCheck = false;
                         lstDevice.Add(objdevice);

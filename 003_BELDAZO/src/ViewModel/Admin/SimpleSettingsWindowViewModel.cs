@@ -282,6 +282,7 @@ namespace BeldaZo.ViewModel.Admin
                 // Must come after m_bCatEnable is set, because it reads the flag to decide the
                 // state of every keyword.
                 EnableCatAllKeywordApplication(lstItem.ID);
+                lstItem.IsChecked = m_bCatEnable ? "Yes" : "No";
             }
             catch (Exception ex)
             {
@@ -324,6 +325,7 @@ namespace BeldaZo.ViewModel.Admin
                 // Must come after m_bCatEnable is set, because it reads the flag to decide the
                 // state of every keyword.
                 EnableCatAllKeywordWhiteList(lstItem.ID);
+                lstItem.IsChecked = m_bCatEnable ? "Yes" : "No";
             }
             catch (Exception ex)
             {
@@ -1208,6 +1210,7 @@ namespace BeldaZo.ViewModel.Admin
                     EnableCatAllKeyword(lstItem.ID);
 
                 }
+                lstItem.IsChecked = m_bCatEnable ? "Yes" : "No";
             }
             catch (Exception ex)
             {
