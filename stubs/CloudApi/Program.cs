@@ -62,6 +62,19 @@ namespace CloudApi
         public string Language = "English";
     }
 
+    // One row of an uploaded report (Records is a JSON array of them): the day (yyyy-MM-dd), the user,
+    // the device (its computer ID), the kind (site, app, call, sms, keyword, category) and the name
+    // (address, program, number, keyword or category). Blocked tells the blocking from the usage report.
+    public class ReportRow
+    {
+        public string Date = "";
+        public int UserID;
+        public string Device = "";
+        public string Kind = "";
+        public string Name = "";
+        public bool Blocked;
+    }
+
     public class Db
     {
         public int LastUserID;
@@ -69,6 +82,7 @@ namespace CloudApi
         public int LastDeviceID;
         public List<User> Users = new List<User>();
         public List<Setting> Settings = new List<Setting>();
+        public List<ReportRow> Reports = new List<ReportRow>();
     }
 
     public static class Program
@@ -363,8 +377,54 @@ namespace CloudApi
 
                 case "BeldaZoReportWebApi/UploadBlockingReport":
                 case "BeldaZoReportWebApi/UploadUsageReport":
-                    File.AppendAllText(Path.Combine(dataFolder, path.Split('/')[1] + ".txt"), q["Records"] + Environment.NewLine);
+                    List<ReportRow> rows = JsonConvert.DeserializeObject<List<ReportRow>>(q["Records"]);
+                    rows.ForEach(r => r.Blocked = path.EndsWith("BlockingReport"));
+                    db.Reports.AddRange(rows);
                     return "Success";
+            }
+            return path.StartsWith("BeldaZoReportWebApi/") ? Report(path.Substring("BeldaZoReportWebApi/".Length), user, q) : null;
+        }
+
+        // 003's report reads, over the user's rows of the last Range days, of the Device when one is given.
+        static string Report(string name, User user, NameValueCollection q)
+        {
+            int range;
+            int.TryParse(q["Range"], out range);
+            string since = DateTime.Today.AddDays(1 - range).ToString("yyyy-MM-dd");
+            List<ReportRow> rows = db.Reports.Where(r => user != null && r.UserID == user.UserID && string.CompareOrdinal(r.Date, since) >= 0
+                && (string.IsNullOrEmpty(q["Device"]) || r.Device == q["Device"])).ToList();
+            Func<string, bool, List<ReportRow>> of = (kind, blocked) => rows.Where(r => r.Kind == kind && r.Blocked == blocked).ToList();
+            Func<string, object> perDay = kind => rows.Where(r => r.Kind == kind).GroupBy(r => r.Date).OrderBy(g => g.Key)
+                .Select(g => new { LogDate = g.Key, LogCount = g.Count(r => !r.Blocked).ToString(), BlockedCount = g.Count(r => r.Blocked).ToString() });
+            Func<List<ReportRow>, Func<ReportRow, string>, string, List<Dictionary<string, string>>> top = (list, key, field) => list.GroupBy(key)
+                .OrderByDescending(g => g.Count()).Take(10).Select(g => new Dictionary<string, string> { { field, g.Key }, { "Count", g.Count().ToString() } }).ToList();
+            List<ReportRow> blocked = rows.Where(r => r.Blocked).ToList();
+            switch (name)
+            {
+                case "CallsPerDay": return JsonConvert.SerializeObject(perDay("call"));
+                case "SitesPerDay": return JsonConvert.SerializeObject(perDay("site"));
+                case "AppsPerDay": return JsonConvert.SerializeObject(perDay("app"));
+                case "SMSPerDay":
+                    return JsonConvert.SerializeObject(of("sms", false).GroupBy(r => r.Date).OrderBy(g => g.Key).Select(g => new { LogDate = g.Key, Count = g.Count().ToString() }));
+                case "Top10SitesUsed": return JsonConvert.SerializeObject(top(of("site", false), r => r.Name, "URL"));
+                case "Top10SitesBlocked": return JsonConvert.SerializeObject(top(of("site", true), r => r.Name, "URL"));
+                case "Top10AppsUsed": return JsonConvert.SerializeObject(top(of("app", false), r => r.Name, "AppName"));
+                case "Top10AppsBlocked": return JsonConvert.SerializeObject(top(of("app", true), r => r.Name, "AppName"));
+                case "Top10Calls": return JsonConvert.SerializeObject(top(of("call", false), r => r.Name, "Number"));
+                case "Top10Blocked": return JsonConvert.SerializeObject(top(of("call", true), r => r.Name, "Number"));
+                case "Top10SMS": return JsonConvert.SerializeObject(top(of("sms", false), r => r.Name, "Number"));
+                case "Top10KeywordsBlocked": return JsonConvert.SerializeObject(top(of("keyword", true), r => r.Name, "keyword"));
+                case "Top10CategoriesBlocked": return JsonConvert.SerializeObject(top(of("category", true), r => r.Name, "Category"));
+                case "Top10SettingsBlocked":
+                    return JsonConvert.SerializeObject(top(blocked.Where(r => SettingOf(user, r.Device) != null).ToList(), r => SettingOf(user, r.Device).FriendlyName, "SettingName"));
+                case "Top10DevicesBlocked":
+                    List<Dictionary<string, string>> devices = top(blocked, r => r.Device, "Device");
+                    devices.ForEach(d => d["FriendlyName"] = user.Devices.Where(x => x.ComputerID == d["Device"]).Select(x => x.FriendlyName).FirstOrDefault() ?? "");
+                    return JsonConvert.SerializeObject(devices);
+                case "Totals":
+                    return JsonConvert.SerializeObject(new { WebUsageTotal = of("site", false).Count.ToString(), WebBlockingTotal = of("site", true).Count.ToString(),
+                        AppUsageTotal = of("app", false).Count.ToString(), AppBlockingTotal = of("app", true).Count.ToString(), CallTotal = of("call", false).Count.ToString(),
+                        CallBlockingTotal = of("call", true).Count.ToString(), SMSTotal = of("sms", false).Count.ToString() });
             }
             return null;
         }

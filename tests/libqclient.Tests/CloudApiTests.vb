@@ -46,8 +46,11 @@ Public Class CloudApiTests
     End Sub
 
     <Fact>
-    Public Sub ABlockingReportIsUploaded()
-        Assert.True(New APIWrapper().UploadBlockingReport("games.example;" & Date.Now.ToString("s"), GlobalObjects.APIKey))
+    Public Sub BlockingAndUsageReportsAreUploaded()
+        Dim records = "[{""Date"":""" & Date.Today.ToString("yyyy-MM-dd") & """,""UserID"":1,""Device"":""" & GlobalSettings.AuthInfo.ComputerID & """,""Kind"":""site"",""Name"":""games.example""}]"
+        Assert.True(New APIWrapper().UploadBlockingReport(records, GlobalObjects.APIKey))
+        Assert.True(New APIWrapper().UploadUsageReport(records, GlobalObjects.APIKey))
+        Assert.False(New APIWrapper().UploadUsageReport("games.example;" & Date.Now.ToString("s"), GlobalObjects.APIKey))
     End Sub
 
     <Fact>
