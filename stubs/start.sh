@@ -28,3 +28,7 @@ if ! answers 8733; then
   setsid nohup mono stubs/BeldaZoLogin/bin/run/BeldaZoLoginStub.exe stubs/BeldaZoLogin/data/users.txt > stubs/BeldaZoLogin/bin/stand-in.log 2>&1 &
   wait_for 8733 "sign-in stand-in"
 fi
+
+# The updater stand-in (stubs/BeldaZoUpdate), where 001 starts c:/windows/syswow64/BeldaZoUpdate.exe
+# (a 64-bit process) under Mono with MONO_IOMAP=all.
+install -D stubs/BeldaZoUpdate/BeldaZoUpdate.sh /windows/syswow64/BeldaZoUpdate.exe

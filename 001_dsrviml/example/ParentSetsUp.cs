@@ -1,8 +1,9 @@
 // README example for 001: does on this computer what the admin app (003, which needs WPF) does for
 // a parent, against the cloud API stand-in. It signs the parent up, signs in, puts one program on
-// this computer's programs list in the cloud settings, keeps the user in BeldaZo.ini and tells a
-// running blocker through the message file. Run with Mono's csharp (see README):
-//   EMAIL=... PASSWORD=... PROGRAM=sleep.exe csharp -r:... 001_dsrviml/example/ParentSetsUp.cs
+// this computer's programs list in the cloud settings (and, with SCHEDULE, one schedule: day, start
+// and stop), keeps the user in BeldaZo.ini and tells a running blocker through the message file.
+// Run with Mono's csharp (see README):
+//   EMAIL=... PASSWORD=... PROGRAM=sleep.exe [SCHEDULE="Every Day,8:00,17:00"] csharp -r:... 001_dsrviml/example/ParentSetsUp.cs
 using System.IO;
 using System.Net;
 using BeldaZoTree;
@@ -25,6 +26,8 @@ programs.Description.Add(new Descriptionitem(1, "Programs"));
 programs.Sites.Add(new Site { SiteID = 1, Checked = true });
 programs.Sites[0].Description.Add(new Descriptionitem(1, program));
 sett.lockData.Programs.Add(programs);
+string[] schedule = (Environment.GetEnvironmentVariable("SCHEDULE") ?? "").Split(',');
+if (schedule.Length == 3) sett.lockData.Schedules.Add(new ScheduleItem(schedule[0], schedule[1], schedule[2]));
 Console.WriteLine("Settings saved: " + wrapper.UpdateSetting(user.UserID, sett.SettingID, sett.LockDataAsStream(), sett.FriendlyName, sett.Description, GlobalObjects.APIKey));
 GlobalSettings.AuthInfo.UserID = user.UserID;
 GlobalSettings.AuthInfo.Email = user.Email;

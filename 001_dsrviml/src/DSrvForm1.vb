@@ -49,8 +49,9 @@ Public Class DSrvForm1
     End Sub
 
     ''' <summary>
-    ''' Loads the machine's identity and user, then checks the licence and fetches this computer's
-    ''' settings, each on its own thread; ReadSettingsAndMessages hands the settings to the form.
+    ''' Loads the machine's identity and user, then checks the licence, fetches this computer's
+    ''' settings and asks for a newer version, each on its own thread; ReadSettingsAndMessages hands
+    ''' the settings to the form.
     ''' Messages left before the start are not acted on.
     ''' </summary>
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -58,6 +59,7 @@ Public Class DSrvForm1
         GlobalObjects.InitMachineID()
         CheckForExpiry.CheckExpiry()
         CheckForExpiry.RefreshData()
+        CheckForExpiry.CheckForUpdate()
     End Sub
 
     ''' <summary>
@@ -101,6 +103,10 @@ Public Class DSrvForm1
         End Select
     End Sub
 
+
+    Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
+        MsgBox(oBeldaZoDataLocal.CheckScheduler())
+    End Sub
 
     Private Sub Button5_Click(sender As Object, e As EventArgs) Handles Button5.Click
 
