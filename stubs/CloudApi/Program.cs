@@ -166,6 +166,9 @@ namespace CloudApi
         {
             User user = db.Users.FirstOrDefault(u => string.Equals(u.Username, q["Username"], StringComparison.OrdinalIgnoreCase))
                      ?? db.Users.FirstOrDefault(u => u.UserID.ToString() == q["Userid"]);
+            // The installer that 003 downloads (another program, not in the project): a blank placeholder of its size.
+            if (path == new Uri(config["LatestVersionURL"]).AbsolutePath.Trim('/'))
+                return new string('\0', int.Parse(config["LatestVersionSize"]));
             switch (path)
             {
                 case "IMLAdvancedUserSettings/AddNewUser":
@@ -219,7 +222,7 @@ namespace CloudApi
 
                 case "BeldaZoUserWebApi/LoginandRetreiveUser":
                     if (user == null || user.Password != q["Password"])
-                        return "Invalid password";
+                        return "null";
                     AddDevice(user, q["Devicename"]);
                     return JsonConvert.SerializeObject(Info<BeldaZoUserInfo>(user));
                 case "BeldaZoUserWebApi/RetreiveUserInfo":
@@ -349,8 +352,12 @@ namespace CloudApi
                     return "url=" + Uri.EscapeDataString(config["LatestVersionURL"]) + "&version=" + Uri.EscapeDataString(config["LatestVersion"]);
                 case "BeldaZoSettingsWebApi/GetSettingsFile":
                     return Json(SettingOf(user, q["Computerid"]) ?? db.Settings.FirstOrDefault(s => user != null && s.UserID == user.UserID));
-                case "BeldaZoSettingsWebApi/MakeandReturnDefaultSetting":
                 case "BeldaZoAdvancedSettings/CreateNewLanguageSettings":
+                    // Without Createnew=True only the computer's own settings, or null when it has none.
+                    if (!string.Equals(q["Createnew"], "True", StringComparison.OrdinalIgnoreCase))
+                        return JsonConvert.SerializeObject(SettingOf(user, q["Devicename"]));
+                    goto case "BeldaZoSettingsWebApi/MakeandReturnDefaultSetting";
+                case "BeldaZoSettingsWebApi/MakeandReturnDefaultSetting":
                     return Json(user == null ? null : MakeDefault(user, q));
                 case "BeldaZoSettingsWebApi/MakeDefaultforThisComputer":
                     Setting named = db.Settings.FirstOrDefault(s => user != null && s.UserID == user.UserID && s.FriendlyName == q["SettingName"]);

@@ -1,10 +1,12 @@
 // Stand-in for the Facebook client package (Facebook.FacebookClient, FacebookOAuthResult), which NuGet here does not
-// serve. Sign-in services are not rebuilt: it builds the login address and reads the browser's return address, as
-// SocialLogIn asks; the Graph calls (Get) are refused, so the Facebook sign-in stops there.
+// serve: it builds the login address, reads the browser's return address and sends the Graph API calls (Get), the
+// members SocialLogIn calls. The Graph API itself can't be reached from the machines here.
 using System;
 using System.Collections.Specialized;
 using System.Linq;
+using System.Net;
 using System.Web;
+using Newtonsoft.Json.Linq;
 
 namespace Facebook
 {
@@ -18,9 +20,13 @@ namespace Facebook
     {
         public Uri GetLoginUrl(object parameters)
         {
-            string query = string.Join("&", parameters.GetType().GetProperties()
+            return new Uri("https://www.facebook.com/dialog/oauth?" + Query(parameters));
+        }
+
+        static string Query(object parameters)
+        {
+            return string.Join("&", parameters.GetType().GetProperties()
                 .Select(p => p.Name + "=" + HttpUtility.UrlEncode(Convert.ToString(p.GetValue(parameters, null)))));
-            return new Uri("https://www.facebook.com/dialog/oauth?" + query);
         }
 
         public bool TryParseOAuthCallbackUrl(Uri url, out FacebookOAuthResult result)
@@ -33,9 +39,11 @@ namespace Facebook
             return true;
         }
 
+        // The Graph API's JSON reply, whose members the caller reads as dynamic.
         public object Get(string path, object parameters)
         {
-            throw new NotSupportedException("Facebook stand-in: the Graph API (" + path + ") is not available here.");
+            using (WebClient client = new WebClient())
+                return JObject.Parse(client.DownloadString("https://graph.facebook.com" + path + "?" + Query(parameters)));
         }
     }
 }
