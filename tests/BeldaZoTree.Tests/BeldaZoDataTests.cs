@@ -63,6 +63,11 @@ public class BeldaZoDataTests
         // Today's item must hold whatever item follows it.
         data.Schedules.Insert(0, new ScheduleItem(today, "0:00", "23:59"));
         Assert.True(data.CheckScheduler());
+
+        BeldaZoData weekdays = new BeldaZoData();
+        weekdays.Schedules.Add(new ScheduleItem("WeekDays", "0:00", "23:59"));
+        bool weekend = DateTime.Now.DayOfWeek == DayOfWeek.Saturday || DateTime.Now.DayOfWeek == DayOfWeek.Sunday;
+        Assert.Equal(!weekend, weekdays.CheckScheduler());
     }
 
     [Fact]

@@ -519,7 +519,7 @@ namespace BeldaZoTree
           }
           else if (nDay == 8)
           { // Weekdays value
-            sValue = "False";
+            sValue = (nCurrentDay >= 2 && nCurrentDay <= 6) ? "True" : "False";
           }
           else if (nDay == 9)
           { //Every Day value
