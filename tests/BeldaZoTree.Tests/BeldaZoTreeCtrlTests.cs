@@ -43,4 +43,26 @@ public class BeldaZoTreeCtrlTests
         Assert.True(cat.Sites[0].Checked);
         Assert.Equal("games.example", tree.Nodes[0].Nodes[0].Text);
     }
+
+    [Fact]
+    public void CheckingTheLastSiteChecksItsCategory()
+    {
+        BeldaZoData data = new BeldaZoData();
+        Category cat = new Category();
+        cat.CategoryID = 1;
+        cat.Description.Add(new Descriptionitem(1, "Games"));
+        Site site = new Site();
+        site.Description.Add(new Descriptionitem(1, "games.example"));
+        cat.Sites.Add(site);
+        data.Blocked.Add(cat);
+
+        BeldaZoTreeCtrl tree = new BeldaZoTreeCtrl();
+        tree.AppLockData = data;
+        tree.TreeType = LockTreeType.BlockedList;
+        tree.RefreshTree(true);
+        tree.Nodes[0].Nodes[0].Checked = true;
+
+        Assert.True(site.Checked);
+        Assert.True(cat.Checked);
+    }
 }

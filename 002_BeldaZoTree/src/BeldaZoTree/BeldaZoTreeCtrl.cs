@@ -421,6 +421,7 @@ namespace BeldaZoTree
                         }
                     }
                     IsRecursive = false;
+                    ((Category)ParentNode.Tag).Checked = ParentNode.Checked;
                 }
             }
 
