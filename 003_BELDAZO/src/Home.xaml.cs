@@ -87,7 +87,7 @@ namespace BELDAZO
                 // Platform is always 1 in these requests.
                 String sUrl = baseururl + cmd + "?appname=" + sAppname + "&apikey=" + sAppKey
                     + "&Userid=" + userid + "&Devicename=" + CommonSettings.AuthInfo.ComputerID + "&Friendlyname=" + CommonSettings.Devicename
-                    + "&Createnew=" + creatnew.ToString() + "&Settingidtocopy=" + settid + "&Newname=" + friendlyname + "&Newdesc=" + description + "&Platform=1&LanguageCode="+Language;
+                    + "&Createnew=" + creatnew.ToString() + "&Settingidtocopy=" + settid + "&Newname=" + Uri.EscapeDataString(friendlyname ?? "") + "&Newdesc=" + Uri.EscapeDataString(description ?? "") + "&Platform=1&LanguageCode="+Language;
                 HttpWebRequest WebRequest = (HttpWebRequest)System.Net.WebRequest.Create(sUrl);
                 string readString = new System.IO.StreamReader(WebRequest.GetResponse().GetResponseStream()).ReadToEnd();
 
