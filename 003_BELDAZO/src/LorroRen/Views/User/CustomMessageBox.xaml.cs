@@ -61,10 +61,8 @@ namespace LorroRen.Views.User
                     jsonresult = JsonConvert.DeserializeObject(jSonResult);
                     string statusCode = jsonresult.responseStatus.status;
                     string statuscode = jsonresult.responseStatus.statusCode;
-                    // The else pairs with the inner if, so a non-success status shows no message;
-                    // only a success status whose content isn't "Success" shows the error.
-                    if (statusCode.Equals("Success") && statuscode.Equals("200"))
-                        if ((string) jsonresult.responseContent == "Success")
+                    // Any status or content other than success shows the error message.
+                    if (statusCode.Equals("Success") && statuscode.Equals("200") && (string) jsonresult.responseContent == "Success")
                         {
                             // Setting DialogResult closes this dialog before the confirmation
                             // opens.
