@@ -738,9 +738,13 @@ namespace BeldaZo.ViewModel.Admin
                 if (DefaultCategories.CheckDefaultCategory(data.Name))
                 {
                     // The field is written directly, bypassing the setter, so this call is what
-                    // updates the binding. Nothing in this class sets it back to false.
+                    // updates the binding. Any other category sets it back to false.
                     _isEditable = true;
                     OnPropertyChanged("IsEditable");
+                }
+                else
+                {
+                    IsEditable = false;
                 }
                 m_categoryid = data.ID;
                 CategoryName = data.Name;

@@ -718,6 +718,10 @@ namespace BeldaZo.ViewModel.Admin
                     _isEditable = true;
                     OnPropertyChanged("IsEditable");
                 }
+                else
+                {
+                    IsEditable = false;
+                }
                 m_categoryid = objSite.ID;
                 CategoryName = objSite.Name;
 

@@ -561,6 +561,10 @@ namespace BeldaZo.ViewModel.Admin
                     _isEditable = true;
                     OnPropertyChanged("IsEditable");
                 }
+                else
+                {
+                    IsEditable = false;
+                }
                 m_categoryid = pData.ID;
                 CategoryName = pData.Name;
                 if (pData.IsChecked == "Yes")

@@ -821,6 +821,10 @@ namespace BeldaZo.ViewModel.Admin
                     _isEditable = true;
                     OnPropertyChanged("IsEditable");
                 }
+                else
+                {
+                    IsEditable = false;
+                }
                 m_categoryid = cat.ID;
                 CategoryName = cat.Name;
                 if (cat.IsChecked == "Yes")
