@@ -271,7 +271,7 @@ namespace BeldaZo.ViewModel.Admin
             {
                 // A non-numeric IDField throws here, before any upload happens.
                 int id = Convert.ToInt32(m_objDevice.IDField);
-                if (!string.IsNullOrEmpty(PhotoField))
+                if (!string.IsNullOrEmpty(PhotoField) && m_bUpdate)
                 {
                     if (!UpdateImage(m_Imagename, PhotoField))
                     {
@@ -378,9 +378,9 @@ namespace BeldaZo.ViewModel.Admin
                 }
 
                 string fileextension = PhotoField.ToUpper();
-                // Takes everything after the first dot in the upper-cased full path. For example,
+                // Takes everything after the last dot in the upper-cased full path. For example,
                 // "C:\PICS\CAT.PNG" gives "PNG".
-                string ext = fileextension.Substring(fileextension.IndexOf(".") + 1);
+                string ext = fileextension.Substring(fileextension.LastIndexOf(".") + 1);
 
                 // Any Type other than "image" (in any case) skips the extension check.
                 if (Type.ToUpper().Equals("IMAGE") && ext != "GIF" && ext != "JPEG" && ext != "JPG" && ext != "PNG")
