@@ -65,8 +65,7 @@ namespace BeldaZo.ViewModel.Admin
             set
             {
                 _LockChecked = value;
-                // Throws if m_settGUI.lockData is null. That can happen after a reset whose XML
-                // failed to parse.
+                // Throws if m_settGUI.lockData is null.
                 CommonSettings.m_settGUI.lockData.IsBeldaZoEnabled = _LockChecked;
                 OnPropertyChanged("LockChecked");
             }
@@ -74,21 +73,23 @@ namespace BeldaZo.ViewModel.Admin
         public RelayCommand<object> Reset { get; set; }
 
         /// <summary>
-        /// Exceptions here are swallowed without logging. A failure before the last line leaves
-        /// Reset null.
+        /// Exceptions here are logged and swallowed. Reset is created first, so it is set even when
+        /// a later line fails.
         /// </summary>
         public GeneralAccountViewModel()
         {
             try
             {
+                Reset = new RelayCommand<object>(OnReset);
                 LockChecked = CommonSettings.m_settGUI.lockData.IsBeldaZoEnabled;
                 // Reassigns Name and Description from m_settGUI, and their setters write the same
                 // values straight back.
                 LoadDetails();
-                Reset = new RelayCommand<object>(OnReset);
             }
             catch (Exception ex)
-            { }
+            {
+                ErrorAnalytics.ErrorLogAnalytics(ex, "GeneralAccountViewModel");
+            }
         }
         private void LoadDetails()
         {
@@ -236,9 +237,15 @@ namespace BeldaZo.ViewModel.Admin
                         // reference.
                         response.ResponseStream.CopyTo(msFile);
                         byte[] bArr = msFile.ToArray();
-                        // Replaces the current lock data even when parsing fails, in which case it
-                        // becomes null.
-                        CommonSettings.m_settGUI.lockData = LockDataFromStream(bArr);
+                        // Replaces the current lock data only when parsing succeeds.
+                        BeldaZoData parsedLockData = LockDataFromStream(bArr);
+                        if (parsedLockData == null)
+                        {
+                            MessageWindow failWindow = new MessageWindow("Failed");
+                            failWindow.ShowDialog();
+                            return;
+                        }
+                        CommonSettings.m_settGUI.lockData = parsedLockData;
                     }
 
                     // Only Name and Description are reloaded. LockChecked keeps its old value
