@@ -453,6 +453,7 @@ namespace BeldaZo.ViewModel.Admin
                         Description = string.Empty;
                         CurrentSel = 0;
                         bChecking = true;
+                        m_chkDefault = true;
                     }
                     else
                     {
