@@ -630,6 +630,9 @@ namespace BeldaZo.ViewModel.Admin
                 int ID = ((SiteData)obj).ID;
                 // Remembering the id makes the keyword commands act on this category.
                 m_categoryid = ID;
+                EditKeyCaption = "Add";
+                SiteName = string.Empty;
+                SiteEnableChecked = false;
                 LoadSiteKeyList(ID);
                 VisibleKeyGrid = Visibility.Visible;
             }

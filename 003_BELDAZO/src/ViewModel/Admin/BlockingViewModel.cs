@@ -609,6 +609,9 @@ namespace BeldaZo.ViewModel.Admin
                 // Keyword add, edit, delete and enable-all all act on m_categoryid, so it must be
                 // set before the keyword grid is shown.
                 m_categoryid = id;
+                EditKeyCaption = "Add";
+                SiteName = string.Empty;
+                SiteEnableChecked = false;
                 LoadSiteKeyList(id);
                 VisibleKeyGrid = System.Windows.Visibility.Visible;
             }

@@ -728,6 +728,9 @@ namespace BeldaZo.ViewModel.Admin
                 int id = ((SiteData)obj).ID;
                 m_categoryid = id;
                
+                EditKeyCaption = "Add";
+                SiteName = string.Empty;
+                SiteEnableChecked = false;
                 LoadSiteKeyList(id);
                 VisibleKeyGrid = System.Windows.Visibility.Visible;
             }

@@ -790,6 +790,9 @@ namespace BeldaZo.ViewModel.Admin
             try
             {
                 m_categoryid = ((SiteData)obj).ID;
+                EditKeyCaption = "Add";
+                SiteName = string.Empty;
+                SiteEnableChecked = false;
                 LoadSiteKeyList(m_categoryid);
                 VisibleKeyGrid = Visibility.Visible;
             }

@@ -703,6 +703,9 @@ namespace BeldaZo.ViewModel.Admin
                 SiteData sit = (SiteData)obj;
                 int nID = sit.ID;
                 m_categoryid = nID;
+                EditKeyCaption = "Add";
+                SiteName = string.Empty;
+                SiteEnableChecked = false;
                 LoadSiteKeyList(nID);
                 VisibleKeyGrid = Visibility.Visible;
             }
