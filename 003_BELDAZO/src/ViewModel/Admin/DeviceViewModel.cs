@@ -340,6 +340,10 @@ namespace BeldaZo.ViewModel.Admin
                 }
                 // Reloads synchronously on this thread after either reply, so the grid reflects
                 // the server's state whichever message was shown.
+                lock (_deviceThreadLock)
+                {
+                    _latestDeviceThread = Thread.CurrentThread;
+                }
                 LoadDevice();
             }
             catch (Exception ex)
@@ -949,13 +953,20 @@ namespace BeldaZo.ViewModel.Admin
                 ErrorAnalytics.ErrorLogAnalytics(ex, "LoadSettingsListInDeviceViewModel");
             }
         }
+        private readonly object _deviceThreadLock = new object();
+        private Thread _latestDeviceThread;
+
         public void LoadDeviceGrid()
         {
             try
             {
-                // Each call starts its own thread. Overlapping loads can finish in any order, and
-                // the last one to assign DeviceList decides what the grid shows.
+                // Each call starts its own thread. Overlapping loads can finish in any order;
+                // only the most recently started one assigns DeviceList.
                 Thread t = new Thread(LoadDevice);
+                lock (_deviceThreadLock)
+                {
+                    _latestDeviceThread = t;
+                }
                 t.Start();
             }
             catch (Exception ex)
@@ -1015,7 +1026,13 @@ namespace BeldaZo.ViewModel.Admin
                     objdevice.DivCheck = false;
                     DeviceList1.Add(objdevice);
                 }
-                DeviceList = DeviceList1;
+                lock (_deviceThreadLock)
+                {
+                    if (Thread.CurrentThread == _latestDeviceThread)
+                    {
+                        DeviceList = DeviceList1;
+                    }
+                }
 
             }
             catch (Exception ex)

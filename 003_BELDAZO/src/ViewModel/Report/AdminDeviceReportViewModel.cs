@@ -175,7 +175,7 @@ namespace BeldaZo.ViewModel.Report
 
         /// <summary>
         /// Runs on a worker thread started by LoadDeviceDetails. Overlapping runs can finish in any
-        /// order, and the last one to assign DeviceList wins.
+        /// order; only the most recently started one assigns DeviceList.
         /// </summary>
         private void LoadDevices()
         {
@@ -231,7 +231,13 @@ namespace BeldaZo.ViewModel.Report
 
             }
             // Assigned once after the list is complete, so bindings never see a half-filled list.
-            DeviceList = applist;
+            lock (_deviceThreadLock)
+            {
+                if (Thread.CurrentThread == _latestDeviceThread)
+                {
+                    DeviceList = applist;
+                }
+            }
 
 
             }
@@ -241,6 +247,9 @@ namespace BeldaZo.ViewModel.Report
             }
         }
 
+        private readonly object _deviceThreadLock = new object();
+        private Thread _latestDeviceThread;
+
         private void LoadDeviceDetails()
         {
             try
@@ -248,6 +257,10 @@ namespace BeldaZo.ViewModel.Report
                 // Starts a new thread and returns at once. This catch covers only thread start;
                 // errors inside LoadDevices are logged there.
                 Thread deviceThread = new Thread(LoadDevices);
+                lock (_deviceThreadLock)
+                {
+                    _latestDeviceThread = deviceThread;
+                }
                 deviceThread.Start();
 
             }
