@@ -240,7 +240,7 @@ namespace BeldaZo.ViewModel.Report
                                     list.SINumber = isnumber.ToString();
                                     list.AppName = appList[i].AppName;
                                     graph.Name = appList[i].AppName;
-                                    list.Count = appList[i].Count.ToString();
+                                    list.Count = appList[i].Count;
                                     // Convert.ToInt32 throws for non-numeric text, and the catch
                                     // then stops the load partway through.
                                     graph.Count = Convert.ToInt32(appList[i].Count);

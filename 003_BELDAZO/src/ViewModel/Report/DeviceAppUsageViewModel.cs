@@ -256,7 +256,7 @@ namespace BeldaZo.ViewModel.Report
                                 // "com.abc.xyz" becomes "abc.xyz", then "xyz".
                                 ADTop10Graph.Name = ADTop10Graph.Name.Replace("com.", string.Empty);
                                 ADTop10Graph.Name = splitstring(ADTop10Graph.Name);
-                                ADTop10App.Count = list[i].Count.ToString();
+                                ADTop10App.Count = list[i].Count;
                                 // A null Count converts to 0. A non-numeric one throws, and the
                                 // catch keeps the rows already added.
                                 ADTop10Graph.Count = Convert.ToInt32(list[i].Count);

@@ -239,7 +239,7 @@ namespace BeldaZo.ViewModel.Report
                                 ADCTop10Blk.SINumber = (i + 1).ToString();
                                 ADCTop10Blk.Number = list[i].Number;
                                 BlockGraph.Number = list[i].Number;
-                                ADCTop10Blk.Count = list[i].Count.ToString();
+                                ADCTop10Blk.Count = list[i].Count;
                                 // A null Count converts to 0. Non-numeric text throws, and the
                                 // catch keeps the rows already added.
                                 BlockGraph.Count = Convert.ToInt32(list[i].Count);

@@ -260,7 +260,7 @@ namespace BeldaZo.ViewModel.Report
                             objTopDevicesUsageModel.SINumber = (i + 1).ToString();
                             objTopDevicesUsageModel.Number = DeviceUsages[i].Number;
                             NumbergraphViewModel.Number = DeviceUsages[i].Number;
-                            objTopDevicesUsageModel.Count = DeviceUsages[i].Count.ToString();
+                            objTopDevicesUsageModel.Count = DeviceUsages[i].Count;
                             // Convert.ToInt32 throws on a non-numeric count. The catch then keeps
                             // the rows added so far and skips the padding.
                             NumbergraphViewModel.Count = Convert.ToInt32(DeviceUsages[i].Count);

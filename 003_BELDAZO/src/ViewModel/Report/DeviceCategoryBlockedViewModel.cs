@@ -269,7 +269,7 @@ namespace BeldaZo.ViewModel.Report
                                 objTopDevicesUsageModel.SINumber = (i + 1).ToString();
                                 objTopDevicesUsageModel.Category = DeviceUsages[i].Category;
                                 DevicegraphViewModel.Name = DeviceUsages[i].Category;
-                                objTopDevicesUsageModel.Count = DeviceUsages[i].Count.ToString();
+                                objTopDevicesUsageModel.Count = DeviceUsages[i].Count;
                                 // A non-numeric count makes Convert.ToInt32 throw. The catch then
                                 // skips both the padding and the notification below.
                                 DevicegraphViewModel.Count = Convert.ToInt32(DeviceUsages[i].Count);

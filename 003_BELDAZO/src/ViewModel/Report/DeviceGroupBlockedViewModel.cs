@@ -269,7 +269,7 @@ namespace BeldaZo.ViewModel.Report
                                 objTopDevicesUsageModel.SINumber = (i + 1).ToString();
                                 objTopDevicesUsageModel.SettingName = DeviceUsages[i].SettingName;
                                 DevicegraphViewModel.Name = DeviceUsages[i].SettingName;
-                                objTopDevicesUsageModel.Count = DeviceUsages[i].Count.ToString();
+                                objTopDevicesUsageModel.Count = DeviceUsages[i].Count;
                                 // A non-numeric count makes Convert.ToInt32 throw. The catch then
                                 // keeps the rows added so far and skips the padding.
                                 DevicegraphViewModel.Count = Convert.ToInt32(DeviceUsages[i].Count);

@@ -275,9 +275,9 @@ namespace BeldaZo.ViewModel.Report
 
                                 #region for kewwordGraph list
                                 keywordGraph.Name = jsonResult[i].keyword;
-                                keyword.Count = jsonResult[i].Count.ToString();
-                                // Count must be an integer string, or this line or the one above
-                                // throws. The catch then logs the error, keeps the rows added so
+                                keyword.Count = jsonResult[i].Count;
+                                // Count must be an integer string or null, or this line throws.
+                                // The catch then logs the error, keeps the rows added so
                                 // far and skips the padding. Both lists are added to only after
                                 // these conversions, so a failed item lands in neither list.
                                 keywordGraph.Count = Convert.ToInt32(jsonResult[i].Count);

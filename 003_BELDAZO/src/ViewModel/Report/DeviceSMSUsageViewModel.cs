@@ -234,7 +234,7 @@ namespace BeldaZo.ViewModel.Report
                                 smsdata.SINumber = ii.ToString();
                                 smsdata.Number = calldata[i].Number;
                                 block.Number = calldata[i].Number;
-                                smsdata.Count = calldata[i].Count.ToString();
+                                smsdata.Count = calldata[i].Count;
                                 // Convert.ToInt32 gives 0 for a null count and throws
                                 // FormatException for non-numeric text.
                                 block.Count = Convert.ToInt32(calldata[i].Count);

@@ -270,9 +270,9 @@ namespace BeldaZo.ViewModel.Report
 
                                 #region for web SiteGraph
                                 webSiteGraph.Name = jsonResult[i].URL;
-                                website.Count = jsonResult[i].Count.ToString();
-                                // A count that is not a valid integer string throws here or on the
-                                // line above. The logged exception leaves earlier rows in place
+                                website.Count = jsonResult[i].Count;
+                                // A count that is not a valid integer string or null throws here.
+                                // The logged exception leaves earlier rows in place
                                 // and skips the padding. The current item is added to neither
                                 // list.
                                 webSiteGraph.Count = Convert.ToInt32(jsonResult[i].Count);

@@ -310,7 +310,7 @@ namespace BeldaZo.ViewModel.Report
                                 // keeps the full URL.
                                 webSiteGraph.URL = splitstring(webSiteGraph.URL);
                                 website.URL = jsonResult[i].URL;
-                                website.Count = jsonResult[i].Count.ToString();
+                                website.Count = jsonResult[i].Count;
                                 // Count must parse as an integer. Otherwise the exception is
                                 // logged, earlier rows stay, the current item is added to neither
                                 // list, and the chart notice below is skipped.

@@ -274,7 +274,7 @@ namespace BeldaZo.ViewModel.Report
 
                                 appgraph.Name = obj[i].AppName;
                                 appgraph.Name = splitstring(appgraph.Name);
-                                app.Count = obj[i].Count.ToString();
+                                app.Count = obj[i].Count;
                                 // Count arrives as text. Null converts to 0, while text that is
                                 // not a whole number throws and stops the loop, leaving the rows
                                 // added so far.

@@ -276,7 +276,7 @@ namespace BeldaZo.ViewModel.Report
                                 // A null AppName throws here and ends the loop in the outer catch.
                                 appgraph.Name = appgraph.Name.Replace("com.", string.Empty);
                                 appgraph.Name = splitstring(appgraph.Name);
-                                app.Count = obj[i].Count.ToString();
+                                app.Count = obj[i].Count;
                                 // Count arrives as text. Null converts to 0, and text that is not
                                 // a whole number throws and stops the loop with the rows added so
                                 // far.

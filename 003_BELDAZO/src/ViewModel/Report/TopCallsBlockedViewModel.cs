@@ -231,7 +231,7 @@ namespace BeldaZo.ViewModel.Report
                                 call.Number = obj[i].Number;
 
                                 numberGraph.Number = obj[i].Number;
-                                call.Count = obj[i].Count.ToString();
+                                call.Count = obj[i].Count;
 
                                 // Count arrives as text. Null converts to 0, and text that is not
                                 // a whole number throws and stops the loop with the rows added so

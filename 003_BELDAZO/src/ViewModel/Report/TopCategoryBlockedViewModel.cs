@@ -205,7 +205,7 @@ namespace BeldaZo.ViewModel.Report
                                 categories.SINumber = (z + 1).ToString();
                                 categories.Category = (appList[z].Category);
                                 categorygraph.Name = (appList[z].Category);
-                                categories.Count = (appList[z].Count.ToString());
+                                categories.Count = appList[z].Count;
                                 // A count Convert.ToInt32 cannot convert throws, ending the load
                                 // at this item.
                                 categorygraph.Count = Convert.ToInt32(appList[z].Count);

@@ -211,7 +211,7 @@ namespace BeldaZo.ViewModel.Report
                                 devices.Device = (openApp[z].Device);
                                 devices.FriendlyName = (openApp[z].FriendlyName);
                                 devicegraph.Name = (openApp[z].FriendlyName);
-                                devices.Count = (openApp[z].Count.ToString());
+                                devices.Count = openApp[z].Count;
                                 // An unconvertible count throws here and stops the load at this
                                 // device.
                                 devicegraph.Count = Convert.ToInt32(openApp[z].Count);

@@ -206,7 +206,7 @@ namespace BeldaZo.ViewModel.Report
                                 topGroupsBlocked.SINumber = (z + 1).ToString();
                                 topGroupsBlocked.SettingName = (appList[z].SettingName);
                                 groupGraph.Name = (appList[z].SettingName);
-                                topGroupsBlocked.Count = (appList[z].Count.ToString());
+                                topGroupsBlocked.Count = appList[z].Count;
                                 // A count that Convert.ToInt32 rejects throws and ends the load
                                 // here.
                                 groupGraph.Count = Convert.ToInt32(appList[z].Count);

@@ -218,7 +218,7 @@ namespace BeldaZo.ViewModel.Report
                                 sml.SINumber = sno.ToString();
                                 sml.Number = newtest[i].Number;
                                 smsGraph.Number = newtest[i].Number;
-                                sml.Count = newtest[i].Count.ToString();
+                                sml.Count = newtest[i].Count;
                                 // A count Convert.ToInt32 cannot read throws. The rows added so
                                 // far stay, and the notification below is skipped.
                                 smsGraph.Count = Convert.ToInt32(newtest[i].Count);

@@ -263,7 +263,7 @@ namespace BeldaZo.ViewModel.Report
                                 // Only the graph label is shortened; the table keeps the full URL.
                                 siteGraph.URL = splitstring(siteGraph.URL);
                                 sml.URL = newtest[i].URL;
-                                sml.Count = newtest[i].Count.ToString();
+                                sml.Count = newtest[i].Count;
                                 // If Convert.ToInt32 cannot read the count, it throws. The rows
                                 // added so far then stay, and the notification below is skipped,
                                 // so the graph keeps its previous collection.
