@@ -61,7 +61,7 @@ namespace BeldaZo.ViewModel.User
             {
                 Submit = new RelayCommand<object>(OnLogin);
 
-                if (Remember == true)
+                if (File.Exists(Directory.GetCurrentDirectory() + "\\Login.json"))
                 {
                     LoadDefaultLogin();
                 }
@@ -119,6 +119,8 @@ namespace BeldaZo.ViewModel.User
                 JavaScriptSerializer json_serializer = new JavaScriptSerializer();
                 BeldaZo.Model.User objUser = new BeldaZo.Model.User();
                 objUser = json_serializer.Deserialize<BeldaZo.Model.User>(strJson);
+                if (objUser == null || !objUser.IsRemember)
+                    return;
 
                 this.UserName = objUser.UserName;
                 this.Password = UnprotectPassword(objUser.Password);
