@@ -547,7 +547,7 @@ namespace BeldaZo.Views.User
             {
                 BeldaZo.Model.User login = new BeldaZo.Model.User();
                 login.UserName = Email.Text;
-                login.Password = Password.Password;
+                login.Password = string.Empty;
                 login.IsRemember = false;
                 JavaScriptSerializer jss = new JavaScriptSerializer();
                 string ProfileList = jss.Serialize(login);
