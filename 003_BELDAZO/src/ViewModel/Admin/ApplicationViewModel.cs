@@ -630,6 +630,9 @@ namespace BeldaZo.ViewModel.Admin
                 int ID = ((SiteData)obj).ID;
                 // Remembering the id makes the keyword commands act on this category.
                 m_categoryid = ID;
+                EditKeyCaption = "Add";
+                SiteName = string.Empty;
+                SiteEnableChecked = false;
                 LoadSiteKeyList(ID);
                 VisibleKeyGrid = Visibility.Visible;
             }
@@ -738,9 +741,13 @@ namespace BeldaZo.ViewModel.Admin
                 if (DefaultCategories.CheckDefaultCategory(data.Name))
                 {
                     // The field is written directly, bypassing the setter, so this call is what
-                    // updates the binding. Nothing in this class sets it back to false.
+                    // updates the binding. Any other category sets it back to false.
                     _isEditable = true;
                     OnPropertyChanged("IsEditable");
+                }
+                else
+                {
+                    IsEditable = false;
                 }
                 m_categoryid = data.ID;
                 CategoryName = data.Name;

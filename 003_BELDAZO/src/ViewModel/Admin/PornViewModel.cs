@@ -561,6 +561,10 @@ namespace BeldaZo.ViewModel.Admin
                     _isEditable = true;
                     OnPropertyChanged("IsEditable");
                 }
+                else
+                {
+                    IsEditable = false;
+                }
                 m_categoryid = pData.ID;
                 CategoryName = pData.Name;
                 if (pData.IsChecked == "Yes")
@@ -786,6 +790,9 @@ namespace BeldaZo.ViewModel.Admin
             try
             {
                 m_categoryid = ((SiteData)obj).ID;
+                EditKeyCaption = "Add";
+                SiteName = string.Empty;
+                SiteEnableChecked = false;
                 LoadSiteKeyList(m_categoryid);
                 VisibleKeyGrid = Visibility.Visible;
             }

@@ -703,6 +703,9 @@ namespace BeldaZo.ViewModel.Admin
                 SiteData sit = (SiteData)obj;
                 int nID = sit.ID;
                 m_categoryid = nID;
+                EditKeyCaption = "Add";
+                SiteName = string.Empty;
+                SiteEnableChecked = false;
                 LoadSiteKeyList(nID);
                 VisibleKeyGrid = Visibility.Visible;
             }
@@ -820,6 +823,10 @@ namespace BeldaZo.ViewModel.Admin
                     // effect as the IsEditable setter.
                     _isEditable = true;
                     OnPropertyChanged("IsEditable");
+                }
+                else
+                {
+                    IsEditable = false;
                 }
                 m_categoryid = cat.ID;
                 CategoryName = cat.Name;
