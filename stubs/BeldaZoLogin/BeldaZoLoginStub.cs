@@ -1,4 +1,4 @@
-// Stand-in for the "BeldaZoLogin" sign-in WCF service that 006_UInstComfirm calls; not the real
+// Stand-in for the "BeldaZoLogin" sign-in WCF service that UInstComfirm calls; not the real
 // server. It serves the calls the client makes, under the same contract name and namespace,
 // with basicHttpBinding on http://127.0.0.1:8733/Service1.svc. Users are the lines
 // "name password" of the users file named as its argument, read at each call; as a licence

@@ -1,5 +1,5 @@
 ' Stand-in for the outside Chilkat XML COM component, which can't be had here: only the members
-' that 004_libLANTETRAClient calls, doing the work over System.Xml.
+' that libLANTETRAClient calls, doing the work over System.Xml.
 ' DecompressSubtree takes a node's text as base64 of gzip-compressed XML (the standard encoding
 ' chosen for this stand-in) and replaces it with the elements that XML holds.
 Imports System.IO

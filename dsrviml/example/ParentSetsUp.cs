@@ -3,7 +3,7 @@
 // this computer's programs list in the cloud settings (and, with SCHEDULE, one schedule: day, start
 // and stop), keeps the user in BeldaZo.ini and tells a running blocker through the message file.
 // Run with Mono's csharp (see README):
-//   EMAIL=... PASSWORD=... PROGRAM=sleep.exe [SCHEDULE="Every Day,8:00,17:00"] csharp -r:... 001_dsrviml/example/ParentSetsUp.cs
+//   EMAIL=... PASSWORD=... PROGRAM=sleep.exe [SCHEDULE="Every Day,8:00,17:00"] csharp -r:... dsrviml/example/ParentSetsUp.cs
 using System.IO;
 using System.Net;
 using BeldaZoTree;
