@@ -316,23 +316,23 @@ namespace BeldaZoTree
               UserID = Convert.ToInt32(arrInfo[0]);
               Email = arrInfo[1].Trim();
 
-              string u1 = (GlobalSettings.ApiURLSetting ?? "https://api.filterservice.example/") + "IMLAdvancedUserSettings/";
-              string u2 = "isSecuredConnection";
-              string u3 = "BeldaZoWindows";
-              string u4 = "<API_KEY>";
+              string baseUrl = (GlobalSettings.ApiURLSetting ?? "https://api.filterservice.example/") + "IMLAdvancedUserSettings/";
+              string method = "isSecuredConnection";
+              string appName = "BeldaZoWindows";
+              string apiKey = "<API_KEY>";
 
               //
               //We need to see if this user should use the secure communication
               //with the API server or not:
               //
 
-              string url = u1 + u2 + "?appname=" + u3 +
-                        "&apikey=" + u4 + "&UserName=" + Email;
+              string url = baseUrl + method + "?appname=" + appName +
+                        "&apikey=" + apiKey + "&UserName=" + Email;
 
 
-              string ssresposnse = new StreamReader(((HttpWebRequest)WebRequest.Create(url)).GetResponse().GetResponseStream()).ReadToEnd();
+              string response = new StreamReader(WebRequest.Create(url).GetResponse().GetResponseStream()).ReadToEnd();
 
-              if (ssresposnse == "false")
+              if (response == "false")
               {
                 //if the user does not require secured API access,
                 //revert to the old URL
