@@ -78,14 +78,14 @@ namespace BELDAZO
             {
                 SettingsForGUI settingitem = new SettingsForGUI();
 
-                string baseururl = CommonSettings.AdvancedBaseUrl;
+                string baseUrl = CommonSettings.AdvancedBaseUrl;
                 string cmd = "CreateNewLanguageSettings";
 
                 string sAppname = CommonSettings.ApplicationName;
                 string sAppKey = CommonSettings.ApiKey;
                 // bool.ToString gives "True"/"False", e.g. "&Createnew=False&Settingidtocopy=7".
                 // Platform is always 1 in these requests.
-                String sUrl = baseururl + cmd + "?appname=" + sAppname + "&apikey=" + sAppKey
+                String sUrl = baseUrl + cmd + "?appname=" + sAppname + "&apikey=" + sAppKey
                     + "&Userid=" + userid + "&Devicename=" + CommonSettings.AuthInfo.ComputerID + "&Friendlyname=" + CommonSettings.Devicename
                     + "&Createnew=" + creatnew.ToString() + "&Settingidtocopy=" + settid + "&Newname=" + Uri.EscapeDataString(friendlyname ?? "") + "&Newdesc=" + Uri.EscapeDataString(description ?? "") + "&Platform=1&LanguageCode="+Language;
                 HttpWebRequest WebRequest = (HttpWebRequest)System.Net.WebRequest.Create(sUrl);
@@ -171,7 +171,7 @@ namespace BELDAZO
                 int userid = CommonSettings.userInfo.userID;
                 string usertoken = CommonSettings.Settingstocken;
                 List<SettingItemComplete> settingitems = new List<SettingItemComplete>();
-                string baseururl = CommonSettings.SettingsBaseURI;
+                string baseUrl = CommonSettings.SettingsBaseURI;
                 string cmd = "GetSettingsListComplete";
 
                 string sAppname = CommonSettings.ApplicationName;
@@ -179,7 +179,7 @@ namespace BELDAZO
 
 
 
-                String sUrl = baseururl + cmd + "?appname=" + sAppname + "&apikey=" + sAppKey
+                String sUrl = baseUrl + cmd + "?appname=" + sAppname + "&apikey=" + sAppKey
                     + "&Userid=" + userid;
 
                 HttpWebRequest WebRequest = (HttpWebRequest)System.Net.WebRequest.Create(sUrl);
@@ -348,20 +348,20 @@ namespace BELDAZO
                         }
                     }));
 
-                    int choosedid = CommonSettings.SelectedSettingsID;
+                    int chosenSettingsId = CommonSettings.SelectedSettingsID;
 
                     if (CommonSettings.IsUseExisting)
                     {
-                        string revsCmd = CommonSettings.SettingsBaseURI + "AssignSettingToDevice";
-                        string revsAppname = CommonSettings.ApplicationName;
-                        string revsAppKey = CommonSettings.ApiKey;
-                        String revsUrl = revsCmd + "?appname=" + revsAppname + "&apikey=" + revsAppKey + "&Settingid=" + choosedid + "&Userid=" +
+                        string assignCmd = CommonSettings.SettingsBaseURI + "AssignSettingToDevice";
+                        string appName = CommonSettings.ApplicationName;
+                        string appKey = CommonSettings.ApiKey;
+                        String assignUrl = assignCmd + "?appname=" + appName + "&apikey=" + appKey + "&Settingid=" + chosenSettingsId + "&Userid=" +
                             CommonSettings.userInfo.userID + "&Devicename=" + CommonSettings.AuthInfo.ComputerID + "&Friendlyname=" + CommonSettings.Devicename + "&Platform=1";
-                        HttpWebRequest revsRequest = (HttpWebRequest)System.Net.WebRequest.Create(revsUrl);
-                        string revsResponse = new StreamReader(revsRequest.GetResponse().GetResponseStream()).ReadToEnd();
+                        HttpWebRequest assignRequest = (HttpWebRequest)System.Net.WebRequest.Create(assignUrl);
+                        string assignResponse = new StreamReader(assignRequest.GetResponse().GetResponseStream()).ReadToEnd();
                         // The reply must be exactly "Success"; anything else leaves settingitem
                         // null and leads to the shutdown message below.
-                        if (revsResponse == "Success")
+                        if (assignResponse == "Success")
                         {
                             // -1 is passed as the settings id here, with createnew false.
                             settingitem = GetDefaultSettingsForUserEx(CommonSettings.userInfo.userID,-1, false, "", "", "", CommonSettings.SelectedLanguageName);
@@ -369,10 +369,10 @@ namespace BELDAZO
                     }
                     else
                     {
-                        // Creates a new record copying choosedid, under the chosen name,
+                        // Creates a new record copying chosenSettingsId, under the chosen name,
                         // description and language.
                         settingitem = GetDefaultSettingsForUserEx(CommonSettings.userInfo.userID,
-                            choosedid, true, CommonSettings.Devicename, CommonSettings.SelectedSettingName, CommonSettings.SelectedDescription, CommonSettings.SelectedLanguageName);
+                            chosenSettingsId, true, CommonSettings.Devicename, CommonSettings.SelectedSettingName, CommonSettings.SelectedDescription, CommonSettings.SelectedLanguageName);
                     }
 
                 }
@@ -498,16 +498,14 @@ namespace BELDAZO
         /// </summary>
         public static string GetMessageFilePath()
         {
-            string useritemID = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData), @"Dratavex\BeldaZo");
-            string file2check = Path.Combine(useritemID, "BeldaZoMsgs.txt");
-            return file2check;
+            string dataFolder = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData), @"Dratavex\BeldaZo");
+            return Path.Combine(dataFolder, "BeldaZoMsgs.txt");
         }
 
         public static string GetUserInfoFilePath()
         {
-            string useritemID = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData), @"Dratavex\BeldaZo");
-            string file2check = Path.Combine(useritemID, "BeldaZoUser.txt");
-            return file2check;
+            string dataFolder = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData), @"Dratavex\BeldaZo");
+            return Path.Combine(dataFolder, "BeldaZoUser.txt");
         }
 
         #endregion
@@ -516,8 +514,8 @@ namespace BELDAZO
         {
             try
             {
-                AdminHome ah = new AdminHome(m_main);
-                m_main.maincontainer.Navigate(ah);
+                AdminHome adminHome = new AdminHome(m_main);
+                m_main.maincontainer.Navigate(adminHome);
             }
             catch(Exception err)
             {
@@ -560,8 +558,8 @@ namespace BELDAZO
                     else if (CommonSettings.userInfo.product == "E")
                     {
                         // bHistoryreport is not set on this path.
-                        ReportHome rp = new ReportHome(m_main);
-                        m_main.maincontainer.Navigate(rp);
+                        ReportHome reportHome = new ReportHome(m_main);
+                        m_main.maincontainer.Navigate(reportHome);
                     }
                     
                 }

@@ -297,20 +297,20 @@ namespace BeldaZo.ViewModel.Admin
                             "&Devicename=" + Uri.EscapeDataString(Name) +
                             "&Settingid=" + SettingsId +
                             "&Photourl=" + imageUrl;
-                WebRequest mytestrequest = WebRequest.Create(url);
-                WebResponse myrresponse = mytestrequest.GetResponse();
-                Stream stream3 = myrresponse.GetResponseStream();
-                StreamReader readdata2 = new StreamReader(stream3);
-                string readoutput2 = readdata2.ReadToEnd();
+                WebRequest request = WebRequest.Create(url);
+                WebResponse response = request.GetResponse();
+                Stream stream = response.GetResponseStream();
+                StreamReader reader = new StreamReader(stream);
+                string reply = reader.ReadToEnd();
                 // Only the exact body "Success" counts as success. Any other text, including a
                 // different case or added whitespace, is reported as a failure.
-                if (readoutput2 == "Success")
+                if (reply == "Success")
                 {
                     MessageWindow window = new MessageWindow(LorroRen.Resources.Updated_Successfully);
                     window.ShowDialog();
                     // On success the frame navigates back to the device list, away from this page.
-                    BELDAZO.Views.Admin.Devices pg1 = new BELDAZO.Views.Admin.Devices(m_main);
-                    m_main.maincontainer.Navigate(pg1);
+                    BELDAZO.Views.Admin.Devices devicesPage = new BELDAZO.Views.Admin.Devices(m_main);
+                    m_main.maincontainer.Navigate(devicesPage);
                 }
                 else
                 {
@@ -463,16 +463,16 @@ namespace BeldaZo.ViewModel.Admin
                         "&Userid=" + userid +
                         "&Username=" + appname +
                         "&Searchstr=" + "&Activefilter=" + filter;
-                WebRequest mytestrequest = WebRequest.Create(url);
-                WebResponse myrresponse = mytestrequest.GetResponse();
-                Stream stream3 = myrresponse.GetResponseStream();
-                StreamReader readdata2 = new StreamReader(stream3);
-                string readoutput2 = readdata2.ReadToEnd();
+                WebRequest request = WebRequest.Create(url);
+                WebResponse response = request.GetResponse();
+                Stream stream = response.GetResponseStream();
+                StreamReader reader = new StreamReader(stream);
+                string reply = reader.ReadToEnd();
                 List<LorroRen.Model.DeviceRecord> deviceObj = new List<LorroRen.Model.DeviceRecord>();
-                if (readoutput2.Contains("ID"))
+                if (reply.Contains("ID"))
                 {
                     JavaScriptSerializer serializer = new JavaScriptSerializer();
-                    deviceObj = serializer.Deserialize<List<LorroRen.Model.DeviceRecord>>(readoutput2);
+                    deviceObj = serializer.Deserialize<List<LorroRen.Model.DeviceRecord>>(reply);
                 }
                 for (int i = 0; i < deviceObj.Count; i++)
                 {

@@ -113,11 +113,9 @@ namespace BeldaZo.ViewModel.Admin
             {
                 string uri = CommonSettings.SettingsBaseURI;
                 string method = "GetAmazonCredentials";
-                string appname = CommonSettings.ApplicationName;
-                string appkey = CommonSettings.ApiKey;
-                WebRequest myre = HttpWebRequest.Create(uri + method + "?Apikey=" + CommonSettings.Apikey + "&Appname=BeldaZoWindows");
-                WebResponse myrre = myre.GetResponse();
-                Stream str = myrre.GetResponseStream();
+                WebRequest request = HttpWebRequest.Create(uri + method + "?Apikey=" + CommonSettings.Apikey + "&Appname=BeldaZoWindows");
+                WebResponse response = request.GetResponse();
+                Stream str = response.GetResponseStream();
                 StreamReader sr = new StreamReader(str);
                 string ress = sr.ReadToEnd();
                 if (ress.Contains("serviceURL"))

@@ -158,11 +158,11 @@ namespace BELDAZO.Views.Admin
                             {
                                 var NewPassword = txtNewPwd.Password;
                                 string strCurrentLine = string.Empty;
-                                string autentication = CommonSettings.AdvancedUserBaseUrl;
-                                string methodicalentication = "ResetPassword";
-                                string appicalentication = CommonSettings.ApplicationName;
-                                string apicalentication = CommonSettings.ApiKey;
-                                string url = autentication + methodicalentication;
+                                string baseUrl = CommonSettings.AdvancedUserBaseUrl;
+                                string methodName = "ResetPassword";
+                                string appName = CommonSettings.ApplicationName;
+                                string apiKey = CommonSettings.ApiKey;
+                                string url = baseUrl + methodName;
                                 // UploadValues sends the pairs as a form-encoded POST. The reply
                                 // body is decoded as UTF-8 text.
                                 using (var client = new WebClient())
@@ -170,8 +170,8 @@ namespace BELDAZO.Views.Admin
                                     var pairs =
                                         new NameValueCollection
                                         {
-                                { "Apikey", apicalentication },
-                                { "Appname", appicalentication },
+                                { "Apikey", apiKey },
+                                { "Appname", appName },
                                 { "Username", User },
                                 { "Oldpassword", OldPassword },
                                 { "Newpassword", NewPassword }

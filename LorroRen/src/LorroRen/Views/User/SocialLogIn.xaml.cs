@@ -102,7 +102,7 @@ namespace LorroRen.Views.User
                 string Email = user.email;
                 string SocialNetwork = "Facebook";
                 string Password = Id;
-                int SocialType = 1;
+                int SocialType = (int)SocialMedia.FaceBook;
                 string Type = CheckMailId(Email);
                 LoadProfileInfo(Type, SocialNetwork, FirstName, LastName, Email, Password, SocialType);
             }
@@ -411,8 +411,8 @@ namespace LorroRen.Views.User
                     }
                     else if (id == -1)
                     {
-                        MessageWindow messss = new MessageWindow(LorroRen.Resources.User_with_the_same_email_id_al);
-                        messss.ShowDialog();
+                        MessageWindow messageWindow = new MessageWindow(LorroRen.Resources.User_with_the_same_email_id_al);
+                        messageWindow.ShowDialog();
                     }
                 }
             }
@@ -428,8 +428,8 @@ namespace LorroRen.Views.User
                 DeviceName.ShowDialog();
                 if (string.IsNullOrEmpty(CommonSettings.Devicename))
                 {
-                    MessageWindow messagess = new MessageWindow(LorroRen.Resources.Cannot_get_the_device_friendly);
-                    messagess.ShowDialog();
+                    MessageWindow messageWindow = new MessageWindow(LorroRen.Resources.Cannot_get_the_device_friendly);
+                    messageWindow.ShowDialog();
                 }
                 String Url = (BeldaZoTree.GlobalSettings.ApiURLSetting ?? "http://api.service.example/") + "BeldaZoUserWebApi/LoginandRetreiveUser" + "?Appname=" + "BeldaZoWindows" + "&Apikey=" + CommonSettings.Apikey + "&Username=" + email + "&Password=" + pwd;
                 WebRequest myrequest = WebRequest.Create(Url);
@@ -639,7 +639,7 @@ namespace LorroRen.Views.User
                 GoogleBrowser.Visibility = Visibility.Hidden;
                 if (!(string.IsNullOrEmpty(FirstName) && string.IsNullOrEmpty(Id) && string.IsNullOrEmpty(LastName) && string.IsNullOrEmpty(Email)))
                 {
-                    LoadProfileInfo(Type, "Google", FirstName, LastName, Email, Id, 2);
+                    LoadProfileInfo(Type, "Google", FirstName, LastName, Email, Id, (int)SocialMedia.GooglePlus);
                 }
             }
             catch (Exception)

@@ -54,7 +54,7 @@ namespace ST.Core.Lib
 
                 string curdir = Directory.GetCurrentDirectory();
                 string currentfilename = @"/ExeFile/BeldaZoSetup.exe";
-                string finalval = curdir + "//" + currentfilename;
+                string setupExePath = curdir + "//" + currentfilename;
 
 
                 string baseVerisonApiURL = CommonSettings.SettingsBaseURI;
@@ -85,8 +85,8 @@ namespace ST.Core.Lib
                 { 
                     Application.Current.Dispatcher.Invoke(DispatcherPriority.Normal, new Action(() =>
                     {
-                        UpdateNotification uinteract = new UpdateNotification(downloadlink, m_NewfileSize, m_Status);
-                        uinteract.ShowDialog();
+                        UpdateNotification updateWindow = new UpdateNotification(downloadlink, m_NewfileSize, m_Status);
+                        updateWindow.ShowDialog();
                     }));
                 }
             }
@@ -161,12 +161,12 @@ namespace ST.Core.Lib
             {
                 string curdir = Directory.GetCurrentDirectory();
                 string currentfilename = @"/ExeFile/BeldaZoSetup.exe";
-                string finalval = curdir + currentfilename;
-                if (File.Exists(finalval))
+                string setupExePath = curdir + currentfilename;
+                if (File.Exists(setupExePath))
                 {
-                    FileInfo f = new FileInfo(finalval);
+                    FileInfo f = new FileInfo(setupExePath);
                     long fsize = f.Length;
-                    FileVersionInfo fv = FileVersionInfo.GetVersionInfo(finalval);
+                    FileVersionInfo fv = FileVersionInfo.GetVersionInfo(setupExePath);
                     m_CurrentVersion = fv.ProductVersion.Trim();
                     return fsize;
                 }
