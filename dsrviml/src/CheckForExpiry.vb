@@ -104,24 +104,24 @@ Public Class CheckForExpiry
 
 
     Public Shared Sub RefreshData()
-        Dim myThread As New Thread(New ThreadStart(AddressOf RefreshData2))
+        Dim myThread As New Thread(New ThreadStart(AddressOf ThreadRefreshData))
         myThread.IsBackground = True
         myThread.Start()
     End Sub
 
-    Private Shared Sub RefreshData2()
+    Private Shared Sub ThreadRefreshData()
         Try
             Dim oApiWrapper As New libqclient.APIWrapper
-            Dim objBeldaZo As libqclient.SettingsForGUI = Nothing
-            oApiWrapper.GetSettingsFile(GlobalSettings.AuthInfo.ComputerID, GlobalSettings.AuthInfo.UserID, GlobalObjects.APIKey, objBeldaZo)
+            Dim downloadedSettings As libqclient.SettingsForGUI = Nothing
+            oApiWrapper.GetSettingsFile(GlobalSettings.AuthInfo.ComputerID, GlobalSettings.AuthInfo.UserID, GlobalObjects.APIKey, downloadedSettings)
 
-            If objBeldaZo IsNot Nothing Then
+            If downloadedSettings IsNot Nothing Then
 
                 ' Flag and object are set under one lock so readers see them together.
                 lockSettingsData.EnterWriteLock()
                 Try
                     IsUpdateDownloaded = True
-                    temporaryObj = objBeldaZo
+                    temporaryObj = downloadedSettings
                 Finally
                     lockSettingsData.ExitWriteLock()
                 End Try

@@ -14,10 +14,10 @@ Public Class clsReadXML
         Dim strmode As String = QueryValue("mode")
         Dim strlan As String = CheckLanguage()
 
-        Dim imllocks As New clsBeldaZoSettings
+        Dim blockSettings As New clsBeldaZoSettings
         Try
-            imllocks = GetEXEBlockString()
-            clsMain.InternalStart(imllocks)
+            blockSettings = GetEXEBlockString()
+            clsMain.InternalStart(blockSettings)
         Catch ex As Exception
 
         End Try
@@ -25,7 +25,7 @@ Public Class clsReadXML
     End Sub
     ''' <summary>
     ''' Collects every block list from one XML file into a clsBeldaZoSettings. On any exception the
-    ''' Catch returns gg with only the fields set so far, and the rest keep their defaults.
+    ''' Catch returns blockSettings with only the fields set so far, and the rest keep their defaults.
     ''' </summary>
     Public Shared Function GetEXEBlockString() As clsBeldaZoSettings
         Dim TitleBlockString As String
@@ -40,7 +40,7 @@ Public Class clsReadXML
         Dim strGroup As String = QueryValue("lan")
         Dim strinfo As String
         Dim c As ChilkatXml
-        Dim gg As New clsBeldaZoSettings
+        Dim blockSettings As New clsBeldaZoSettings
         Try
             Dim str, typestr As String
             ' The client file is used only when both values match exactly; a missing registry
@@ -56,35 +56,35 @@ Public Class clsReadXML
             ' from the node held in LANTETRABlocks. Keep that pair when adding sections.
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "application")
-            gg.TITLEBlockString = LANTETRABlocks.GetChildContent("programtitles")
+            blockSettings.TITLEBlockString = LANTETRABlocks.GetChildContent("programtitles")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "application")
             ' The td and cp flags each append the same systemblock group entry. With both set to
             ' "1", that entry appears twice in the title list.
             If LANTETRABlocks.GetChildContent("td") = "1" Then
-                If gg.TITLEBlockString = "" Then
+                If blockSettings.TITLEBlockString = "" Then
                     LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
                     LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "systemblock")
-                    gg.TITLEBlockString = LANTETRABlocks.GetChildContent("g" & strGroup & "1")
+                    blockSettings.TITLEBlockString = LANTETRABlocks.GetChildContent("g" & strGroup & "1")
                 Else
                     LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
                     LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "systemblock")
                     ' Lists are joined with "^" and the first entry has no leading caret. For
                     ' example, "a" plus "b" gives "a^b".
-                    gg.TITLEBlockString = gg.TITLEBlockString & "^" & LANTETRABlocks.GetChildContent("g" & strGroup & "1")
+                    blockSettings.TITLEBlockString = blockSettings.TITLEBlockString & "^" & LANTETRABlocks.GetChildContent("g" & strGroup & "1")
                 End If
             End If
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "application")
             If LANTETRABlocks.GetChildContent("cp") = "1" Then
-                If gg.TITLEBlockString = "" Then
+                If blockSettings.TITLEBlockString = "" Then
                     LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
                     LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "systemblock")
-                    gg.TITLEBlockString = LANTETRABlocks.GetChildContent("g" & strGroup & "1")
+                    blockSettings.TITLEBlockString = LANTETRABlocks.GetChildContent("g" & strGroup & "1")
                 Else
                     LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
                     LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "systemblock")
-                    gg.TITLEBlockString = gg.TITLEBlockString & "^" & LANTETRABlocks.GetChildContent("g" & strGroup & "1")
+                    blockSettings.TITLEBlockString = blockSettings.TITLEBlockString & "^" & LANTETRABlocks.GetChildContent("g" & strGroup & "1")
                 End If
             End If
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
@@ -116,10 +116,10 @@ Public Class clsReadXML
                             If InStr(strinfo, ".exe") < 1 Then
                                 strinfo = strinfo & ".exe"
                             End If
-                            If gg.EXEBlockString = "" Then
-                                gg.EXEBlockString = LCase(strinfo)
+                            If blockSettings.EXEBlockString = "" Then
+                                blockSettings.EXEBlockString = LCase(strinfo)
                             Else
-                                gg.EXEBlockString = gg.EXEBlockString & "^" & LCase(strinfo)
+                                blockSettings.EXEBlockString = blockSettings.EXEBlockString & "^" & LCase(strinfo)
                             End If
                         End If
                     Case "web"
@@ -130,10 +130,10 @@ Public Class clsReadXML
                             c = c.GetParent()
                             c = c.FindChild("instructions")
 
-                            If gg.URLBlockString = "" Then
-                                gg.URLBlockString = c.Content
+                            If blockSettings.URLBlockString = "" Then
+                                blockSettings.URLBlockString = c.Content
                             Else
-                                gg.URLBlockString = gg.URLBlockString & "^" & c.Content
+                                blockSettings.URLBlockString = blockSettings.URLBlockString & "^" & c.Content
                             End If
                         End If
                     ' A "both" item adds its instructions text to the URL list and to the title
@@ -145,15 +145,15 @@ Public Class clsReadXML
                         If xmlvalue = "1" Then
                             c = c.GetParent()
                             c = c.FindChild("instructions")
-                            If gg.URLBlockString = "" Then
-                                gg.URLBlockString = c.Content
+                            If blockSettings.URLBlockString = "" Then
+                                blockSettings.URLBlockString = c.Content
                             Else
-                                gg.URLBlockString = gg.URLBlockString & "^" & c.Content
+                                blockSettings.URLBlockString = blockSettings.URLBlockString & "^" & c.Content
                             End If
-                            If gg.TITLEBlockString = "" Then
-                                gg.TITLEBlockString = c.Content
+                            If blockSettings.TITLEBlockString = "" Then
+                                blockSettings.TITLEBlockString = c.Content
                             Else
-                                gg.TITLEBlockString = gg.TITLEBlockString & "^" & c.Content
+                                blockSettings.TITLEBlockString = blockSettings.TITLEBlockString & "^" & c.Content
                             End If
                         End If
                 End Select
@@ -166,28 +166,28 @@ Public Class clsReadXML
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "application")
             ' PTB adds to the EXE list built from the blockitems above.
-            If gg.EXEBlockString = "" Then
-                gg.EXEBlockString = LANTETRABlocks.GetChildContent("PTB")
+            If blockSettings.EXEBlockString = "" Then
+                blockSettings.EXEBlockString = LANTETRABlocks.GetChildContent("PTB")
             ElseIf LANTETRABlocks.GetChildContent("PTB") <> "" Then
-                gg.EXEBlockString = gg.EXEBlockString & "^" & LANTETRABlocks.GetChildContent("PTB")
+                blockSettings.EXEBlockString = blockSettings.EXEBlockString & "^" & LANTETRABlocks.GetChildContent("PTB")
             End If
-            gg.strAdHocURL = LANTETRABlocks.GetChildContent("WTB")
-            gg.strNotify = LANTETRABlocks.GetChildContent("notify")
+            blockSettings.strAdHocURL = LANTETRABlocks.GetChildContent("WTB")
+            blockSettings.strNotify = LANTETRABlocks.GetChildContent("notify")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "wtb")
             ' Read through ReadData, which loads its own fixed file, not the one loaded above.
-            gg.gPatternMatch = ReadData("wtb", "patternmatch")
+            blockSettings.gPatternMatch = ReadData("wtb", "patternmatch")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "titleblock")
-            gg.gTitlePMatch = LANTETRABlocks.GetChildContent("patternmatch")
+            blockSettings.gTitlePMatch = LANTETRABlocks.GetChildContent("patternmatch")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "donotblock")
-            gg.gWhiteListPMatch = LANTETRABlocks.GetChildContent("patternmatch")
-            gg.gDoNotBlockString = LANTETRABlocks.GetChildContent("dnbstring")
+            blockSettings.gWhiteListPMatch = LANTETRABlocks.GetChildContent("patternmatch")
+            blockSettings.gDoNotBlockString = LANTETRABlocks.GetChildContent("dnbstring")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "reports")
-            gg.gLogpath = LANTETRABlocks.GetChildContent("directory")
-            gg.gReportFormat = LANTETRABlocks.GetChildContent("format")
+            blockSettings.gLogpath = LANTETRABlocks.GetChildContent("directory")
+            blockSettings.gReportFormat = LANTETRABlocks.GetChildContent("format")
             ' Every active language adds "^" before its list, so strload starts with a caret. With
             ' english and french active it is "^<english>^<french>". With none active it stays
             ' empty.
@@ -311,41 +311,41 @@ Public Class clsReadXML
                 strload = strload & "^" & LANTETRABlocks.GetChildContent("arabic")
             End If
 
-            gg.strPorn = strload
+            blockSettings.strPorn = strload
             ' Must run after EXEBlockString is set from the blockitems and PTB, because it appends to that value.
-            GetWindowsSytemBlocking(gg)
+            GetWindowsSytemBlocking(blockSettings)
             Dim rresult As String = ""
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "reports")
             rresult = LANTETRABlocks.GetChildContent("logblocking")
             If rresult = "1" Then
-                gg.gBlockReportEnabled = True
+                blockSettings.gBlockReportEnabled = True
             Else
-                gg.gBlockReportEnabled = False
+                blockSettings.gBlockReportEnabled = False
             End If
             rresult = LANTETRABlocks.GetChildContent("logwebtitles")
             If rresult = "1" Then
-                gg.gWebReportEnabled = True
+                blockSettings.gWebReportEnabled = True
             Else
-                gg.gWebReportEnabled = False
+                blockSettings.gWebReportEnabled = False
             End If
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "donotblock")
             rresult = LANTETRABlocks.GetChildContent("blockallother")
             If rresult = "1" Then
-                gg.gBlockAllOthers = True
+                blockSettings.gBlockAllOthers = True
             Else
-                gg.gBlockAllOthers = False
+                blockSettings.gBlockAllOthers = False
             End If
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "application")
-            gg.strNotify = LANTETRABlocks.GetChildContent("notify")
+            blockSettings.strNotify = LANTETRABlocks.GetChildContent("notify")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "config")
             LANTETRABlocks = xml.SearchForTag(LANTETRABlocks, "notifications")
             ' Three messages per group, with keys "g<lan>1" to "g<lan>3".
-            gg.NotificationMsg1 = LANTETRABlocks.GetChildContent("g" & strGroup & "1")
-            gg.NotificationMsg2 = LANTETRABlocks.GetChildContent("g" & strGroup & "2")
-            gg.NotificationMsg3 = LANTETRABlocks.GetChildContent("g" & strGroup & "3")
+            blockSettings.NotificationMsg1 = LANTETRABlocks.GetChildContent("g" & strGroup & "1")
+            blockSettings.NotificationMsg2 = LANTETRABlocks.GetChildContent("g" & strGroup & "2")
+            blockSettings.NotificationMsg3 = LANTETRABlocks.GetChildContent("g" & strGroup & "3")
 
             xml = Nothing
             LANTETRABlocks = Nothing
@@ -354,7 +354,7 @@ Public Class clsReadXML
             xml = Nothing
             LANTETRABlocks = Nothing
         End Try
-        Return gg
+        Return blockSettings
     End Function
     ''' <summary>
     ''' Registry-free variant that builds strPorn through ReadData. On Error Resume Next lets a

@@ -33,19 +33,19 @@ Public Class AllowAccessForm
             End If
         End If
 
-        Dim ldfrm As New LoginServiceCallForm
+        Dim loginForm As New LoginServiceCallForm
         Try
-            Dim result As String = ldfrm.LoginUser(UsernameTextBox.Text.Trim, PasswordTextBox.Text.Trim)
+            Dim result As String = loginForm.LoginUser(UsernameTextBox.Text.Trim, PasswordTextBox.Text.Trim)
             If result = "Success" Then
-                Dim domanstr = URLStr
+                Dim domainName = URLStr
                 Dim msgstr As String = ""
                 If userSel = UserSelectionType.OpenURL Or userSel = UserSelectionType.WLDomain Then
                     Dim u As Uri = New Uri(URLStr)
-                    domanstr = u.Host
+                    domainName = u.Host
                 End If
                 If userSel = UserSelectionType.WLURL Or userSel = UserSelectionType.WLDomain Then
-                    Dim xlp As New XMLCloundCallForm
-                    Dim settingData As SettingsForGUI = xlp.GetDefaultSettingsForUserEx(GlobalObjects.CurrentUserInfo.UserID, 0, False, "", "")
+                    Dim cloudCallForm As New XMLCloundCallForm
+                    Dim settingData As SettingsForGUI = cloudCallForm.GetDefaultSettingsForUserEx(GlobalObjects.CurrentUserInfo.UserID, 0, False, "", "")
                     If settingData IsNot Nothing Then
                         Dim lckData As BeldaZoTree.BeldaZoData = settingData.lockData
                         ' With no whitelist category, one is created. New sites always go into the
@@ -59,13 +59,13 @@ Public Class AllowAccessForm
                         End If
                         Dim newSite As New BeldaZoTree.Site
                         newSite.SiteID = lckData.WhiteList(0).GetNextSiteID
-                        newSite.Description.Add(New BeldaZoTree.Descriptionitem(1, domanstr))
+                        newSite.Description.Add(New BeldaZoTree.Descriptionitem(1, domainName))
                         newSite.Checked = True
                         lckData.WhiteList(0).Sites.Add(newSite)
-                        Dim xlpSet As New XMLCloundCallForm
+                        Dim saveCallForm As New XMLCloundCallForm
                         ' The cloud settings are saved before the message file is written. If this
                         ' call throws, no message is written and the result is 0.
-                        xlpSet.UpdateSetting(GlobalObjects.CurrentUserInfo.UserID, settingData.SettingID, settingData.LockDataAsStream, settingData.FriendlyName, settingData.Description)
+                        saveCallForm.UpdateSetting(GlobalObjects.CurrentUserInfo.UserID, settingData.SettingID, settingData.LockDataAsStream, settingData.FriendlyName, settingData.Description)
                         msgstr = "update"
                     End If
                 Else
@@ -82,7 +82,7 @@ Public Class AllowAccessForm
                         Case 4
                             interval = 1440
                     End Select
-                    msgstr = "whitelisturl;" + interval.ToString() + ";" + domanstr
+                    msgstr = "whitelisturl;" + interval.ToString() + ";" + domainName
                 End If
                 ' msgstr stays empty when no settings came back, so nothing is written but the
                 ' result is still 1.

@@ -84,9 +84,9 @@ Public Class XMLCloundCallForm
             wrapper = New APIWrapper
             Select Case typeOfCall
                 Case CloundFunctions.GetDefaultSettingsForUserEx
-                    Dim Funcres As SettingsForGUI = Nothing
-                    wrapper.GetDefaultSettingsEx(useridParam, createNewSettingsParam, settingIDParam, BeldaZoTree.GlobalSettings.AuthInfo.ComputerID, friendlyNameParam, descriptionParam, GlobalObjects.APIKey, Funcres)
-                    Me.resultObj = Funcres
+                    Dim defaultSettings As SettingsForGUI = Nothing
+                    wrapper.GetDefaultSettingsEx(useridParam, createNewSettingsParam, settingIDParam, BeldaZoTree.GlobalSettings.AuthInfo.ComputerID, friendlyNameParam, descriptionParam, GlobalObjects.APIKey, defaultSettings)
+                    Me.resultObj = defaultSettings
                 Case CloundFunctions.UpdateSetting
 
                     Me.resultObj = wrapper.UpdateSetting(useridParam, settingIDParam, settingFileParam, friendlyNameParam, descriptionParam, GlobalObjects.APIKey)
