@@ -200,12 +200,12 @@ namespace BeldaZo.ViewModel.Report
                     // the UI thread.
                     var request = (HttpWebRequest)System.Net.WebRequest.Create(URI + functionname + "?appname=" + CommonSettings.ApplicationName + "&apikey=" + CommonSettings.ApiKey + "&Userid=" + userID + "&Range=" + days + "&Device=" + "");
                     var response = request.GetResponse();
-                    string apptop10blockedresponse = new System.IO.StreamReader(response.GetResponseStream()).ReadToEnd();
+                    string responseText = new System.IO.StreamReader(response.GetResponseStream()).ReadToEnd();
 
                     System.Web.Script.Serialization.JavaScriptSerializer ser = new System.Web.Script.Serialization.JavaScriptSerializer();
                     // Each entry of the JSON array becomes one ReportData. A JSON null yields
                     // null, which skips the table and leaves only the blank chart padding below.
-                    List<ReportData> webBlockList = ser.Deserialize<List<ReportData>>(apptop10blockedresponse);
+                    List<ReportData> webBlockList = ser.Deserialize<List<ReportData>>(responseText);
                     #endregion
 
                     if (webBlockList != null)

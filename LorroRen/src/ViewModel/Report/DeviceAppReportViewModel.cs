@@ -199,12 +199,12 @@ namespace BeldaZo.ViewModel.Report
                         // thread until the full body has been read.
                         var request = (HttpWebRequest)System.Net.WebRequest.Create(URI + functionname + "?appname=" + CommonSettings.ApplicationName + "&apikey=" + CommonSettings.ApiKey + "&Userid=" + userID + "&Range=" + days + "&Device=" + selectedDevice);
                         var response = request.GetResponse();
-                        string apptop10blockedresponse = new System.IO.StreamReader(response.GetResponseStream()).ReadToEnd();
+                        string responseText = new System.IO.StreamReader(response.GetResponseStream()).ReadToEnd();
 
                         System.Web.Script.Serialization.JavaScriptSerializer ser = new System.Web.Script.Serialization.JavaScriptSerializer();
                         // A JSON null yields null. The table and both charts then stay empty,
                         // because the padding below sits inside the null check.
-                        List<ReportData> appBlockList = ser.Deserialize<List<ReportData>>(apptop10blockedresponse);
+                        List<ReportData> appBlockList = ser.Deserialize<List<ReportData>>(responseText);
                         #endregion
 
                         if (appBlockList != null)

@@ -242,20 +242,20 @@ namespace BeldaZo.ViewModel.Report
                     // chart below is still padded to ten bars.
                     if (smsData != null)
                     {
-                        int smscou = smsData.Count;
+                        int rowCount = smsData.Count;
                         // An empty result becomes one placeholder row, with the localized
                         // no-record text in the serial-number column, so the table is never blank.
-                        if (smscou == 0)
+                        if (rowCount == 0)
                         {
-                            SMSData emp = new SMSData();
-                            emp.SINumber = LorroRen.Resources.No_record_found;
-                            emp.Count = "";
-                            emp.LogDate = "";
-                            SMSData.Add(emp);
+                            SMSData placeholderRow = new SMSData();
+                            placeholderRow.SINumber = LorroRen.Resources.No_record_found;
+                            placeholderRow.Count = "";
+                            placeholderRow.LogDate = "";
+                            SMSData.Add(placeholderRow);
                         }
                         else
                         {
-                            for (var i = 0; i < smscou; i++)
+                            for (var i = 0; i < rowCount; i++)
                             {
                                 SMSData smsdata = new SMSData();
                                 // Serial numbers are 1-based: the first row shows "1".

@@ -208,17 +208,17 @@ namespace BeldaZo.ViewModel.Report
                     calldata = ser.Deserialize<List<SMS>>(results);
                     if (calldata != null)
                     {
-                        int callcou = calldata.Count;
+                        int rowCount = calldata.Count;
                         // An empty result gives one placeholder row and a null chart list, so the
                         // chart has no bars at all. This differs from the per-day screens, which
                         // show ten empty bars.
-                        if (callcou == 0)
+                        if (rowCount == 0)
                         {
-                            SMS emp = new SMS();
-                            emp.SINumber = LorroRen.Resources.No_records_found;
-                            emp.Number = "";
-                            emp.Count = "";
-                            SMSList.Add(emp);
+                            SMS placeholderRow = new SMS();
+                            placeholderRow.SINumber = LorroRen.Resources.No_records_found;
+                            placeholderRow.Number = "";
+                            placeholderRow.Count = "";
+                            SMSList.Add(placeholderRow);
                             SMSGraphList = null;
                         }
                         else
@@ -226,7 +226,7 @@ namespace BeldaZo.ViewModel.Report
                             // Every returned entry goes to both the table and the chart. Nothing
                             // here caps the chart at ten, and ranks follow response order starting
                             // at 1.
-                            for (var i = 0; i < callcou; i++)
+                            for (var i = 0; i < rowCount; i++)
                             {
                                 SMS smsdata = new SMS();
                                 TopSMSUsageViewModel.SMSGraph block = new TopSMSUsageViewModel.SMSGraph();

@@ -234,21 +234,21 @@ namespace BeldaZo.ViewModel.Report
                     reportData = ser.Deserialize<List<ReportData>>(results);
                     if (reportData != null)
                     {
-                        int reportcou = reportData.Count;
+                        int rowCount = reportData.Count;
                         // An empty result becomes one placeholder row carrying the localized
                         // no-record text, so the table is not blank.
-                        if (reportcou == 0)
+                        if (rowCount == 0)
                         {
-                            ReportData emp = new ReportData();
-                            emp.SINumber = LorroRen.Resources.No_record_found;
-                            emp.BlockedCount = "";
-                            emp.LogCount = "";
-                            emp.LogDate = "";
-                            WebData.Add(emp);
+                            ReportData placeholderRow = new ReportData();
+                            placeholderRow.SINumber = LorroRen.Resources.No_record_found;
+                            placeholderRow.BlockedCount = "";
+                            placeholderRow.LogCount = "";
+                            placeholderRow.LogDate = "";
+                            WebData.Add(placeholderRow);
                         }
                         else
                         {
-                            for (var i = 0; i < reportcou; i++)
+                            for (var i = 0; i < rowCount; i++)
                             {
                                 ReportData webdata = new ReportData();
                                 int ii = i + 1;

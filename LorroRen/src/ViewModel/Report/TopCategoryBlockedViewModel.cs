@@ -183,10 +183,10 @@ namespace BeldaZo.ViewModel.Report
                     List<Categories> appList = serializer.Deserialize<List<Categories>>(DResult);
                     if (appList != null)
                     {
-                        int count8 = appList.Count;
+                        int rowCount = appList.Count;
                         // An empty result shows one placeholder row with the not-found text in the
                         // number column. The chart gets no real entries.
-                        if (count8 == 0)
+                        if (rowCount == 0)
                         {
                             Categories categories = new Categories();
                             categories.SINumber = LorroRen.Resources.No_record_found;
@@ -196,7 +196,7 @@ namespace BeldaZo.ViewModel.Report
                         }
                         else
                         {
-                            for (int z = 0; z < count8; z++)
+                            for (int z = 0; z < rowCount; z++)
                             {
                                 Categories categories = new Categories();
                                 CategoryGraph categorygraph = new CategoryGraph();

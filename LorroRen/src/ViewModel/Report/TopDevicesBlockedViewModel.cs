@@ -186,10 +186,10 @@ namespace BeldaZo.ViewModel.Report
                     List<UserDevices> openApp = serializer.Deserialize<List<UserDevices>>(DResult);
                     if (openApp != null)
                     {
-                        int count8 = openApp.Count;
+                        int rowCount = openApp.Count;
                         // No results yields a single placeholder row with the not-found text as
                         // its number and blank Device, FriendlyName and Count.
-                        if (count8 == 0)
+                        if (rowCount == 0)
                         {
                             UserDevices applicationUsage = new UserDevices();
                             applicationUsage.SINumber = LorroRen.Resources.No_record_found;
@@ -200,7 +200,7 @@ namespace BeldaZo.ViewModel.Report
                         }
                         else
                         {
-                            for (int z = 0; z < count8; z++)
+                            for (int z = 0; z < rowCount; z++)
                             {
                                 UserDevices devices = new UserDevices();
                                 DeviceGraph devicegraph = new DeviceGraph();

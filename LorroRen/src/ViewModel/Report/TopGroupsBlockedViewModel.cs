@@ -184,10 +184,10 @@ namespace BeldaZo.ViewModel.Report
                     List<Group> appList = serializer.Deserialize<List<Group>>(DResult);
                     if (appList != null)
                     {
-                        int count8 = appList.Count;
+                        int rowCount = appList.Count;
                         // With no results the table shows one placeholder row carrying the
                         // not-found text in the number column.
-                        if (count8 == 0)
+                        if (rowCount == 0)
                         {
                             Group group = new Group();
                             group.SINumber = LorroRen.Resources.No_record_found;
@@ -197,7 +197,7 @@ namespace BeldaZo.ViewModel.Report
                         }
                         else
                         {
-                            for (int z = 0; z < count8; z++)
+                            for (int z = 0; z < rowCount; z++)
                             {
                                 Group topGroupsBlocked = new Group();
                                 GroupGraph groupGraph = new GroupGraph();
