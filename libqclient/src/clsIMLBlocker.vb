@@ -67,7 +67,7 @@ Public Class clsIMLBlocker
     ''' again.
     ''' </summary>
     Private Shared Function TakeURL(ByRef recentUri As Object) As String
-        Dim url As String = CStr(recentUri & "").Trim()
+        Dim url As String = (recentUri & "").Trim()
         recentUri = ""
         Return url
     End Function

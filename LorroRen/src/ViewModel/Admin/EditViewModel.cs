@@ -366,12 +366,12 @@ namespace BeldaZo.ViewModel.Admin
                 string message = "";
                 // Both sides are compared in KB rounded to 4 places. A 0-byte file rounds to 0,
                 // while a 1-byte file gives 0.001 and passes this check.
-                if (Math.Round((double.Parse(file.Length.ToString()) / 1024), 4) == 0)
+                if (Math.Round(((double)file.Length / 1024), 4) == 0)
                 {
                     message = LorroRen.Resources.Please_select_a_file;
                     return message;
                 }
-                else if (Math.Round((double.Parse(file.Length.ToString()) / 1024), 4) > Math.Round((double)(maxFileSize / 1024), 4))
+                else if (Math.Round(((double)file.Length / 1024), 4) > Math.Round(maxFileSize / 1024, 4))
                 {
                     message = LorroRen.Resources.Cannot_upload_file_more_than_1;
                     return message;
