@@ -592,6 +592,7 @@ namespace BeldaZo.ViewModel.Admin
             }
             catch (Exception Ex)
             {
+                ErrorAnalytics.ErrorLogAnalytics(Ex, "LockDataFromStreamInPhoneCallSettingsViewModel");
                 return null;
             }
         }
