@@ -142,20 +142,23 @@ Public Class CheckForExpiry
 
     Private Shared Sub ThreadCheckForUpdate()
         LastVersionCheck = Date.Now
-        Dim oAPiWrapper As New libqclient.APIWrapper
-        Dim oVersion As VersionInfoRecord = Nothing
+        Try
+            Dim oAPiWrapper As New libqclient.APIWrapper
+            Dim oVersion As VersionInfoRecord = Nothing
 
-        oAPiWrapper.IsNewVersionAvailable(GlobalSettings.AuthInfo.IMLVersion, "Windows", "Update", GlobalObjects.APIKey, oVersion)
-        If oVersion IsNot Nothing Then
-            Dim str As String = ""
-            If Environment.Is64BitProcess Then
-                str = "c:/windows/syswow64/BeldaZoUpdate.exe"
-            Else
-                str = "c:/windows/system32/BeldaZoUpdate.exe"
+            oAPiWrapper.IsNewVersionAvailable(GlobalSettings.AuthInfo.IMLVersion, "Windows", "Update", GlobalObjects.APIKey, oVersion)
+            If oVersion IsNot Nothing Then
+                Dim str As String = ""
+                If Environment.Is64BitProcess Then
+                    str = "c:/windows/syswow64/BeldaZoUpdate.exe"
+                Else
+                    str = "c:/windows/system32/BeldaZoUpdate.exe"
+                End If
+                ' Each value is quoted separately, so spaces or quotes keep it one argument.
+                Process.Start(New ProcessStartInfo(str) With {.Arguments = QuoteArgument(oVersion.versionStr) & " " & QuoteArgument(oVersion.downloadURL)})
             End If
-            ' Each value is quoted separately, so spaces or quotes keep it one argument.
-            Process.Start(New ProcessStartInfo(str) With {.Arguments = QuoteArgument(oVersion.versionStr) & " " & QuoteArgument(oVersion.downloadURL)})
-        End If
+        Catch ex As Exception
+        End Try
     End Sub
 
     ''' <summary>

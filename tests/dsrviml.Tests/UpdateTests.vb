@@ -19,4 +19,27 @@ Public Class UpdateTests
         Assert.Equal({offered.versionStr, offered.downloadURL}, File.ReadAllLines(UpdaterRecord))
     End Sub
 
+    <Fact>
+    Public Sub WithoutTheUpdaterTheProgramGoesOnRunning()
+        ' The program runs in a process of its own, pointed at the stand-in as the README does,
+        ' because the test host lets an exception that escapes a thread pass.
+        Dim exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "dsrviml.exe")
+        Dim config = File.ReadAllText(exe & ".config")
+        If Not config.Contains("ApiURL") Then
+            File.WriteAllText(exe & ".config", config.Replace("<configuration>", "<configuration><appSettings><add key=""ApiURL"" value=""" & GlobalSettings.ApiURL & """ /></appSettings>"))
+        End If
+        NewParent(Sub(data)
+                  End Sub)
+        Dim updater = "/windows/syswow64/BeldaZoUpdate.exe"
+        File.Move(updater, updater & ".away")
+        Try
+            Using program = Process.Start("mono", exe)
+                Assert.False(program.WaitForExit(5000))
+                program.Kill()
+            End Using
+        Finally
+            File.Move(updater & ".away", updater)
+        End Try
+    End Sub
+
 End Class
