@@ -105,7 +105,7 @@ Public Class DSrvForm1
 
 
     Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
-        MsgBox(oBeldaZoDataLocal.CheckScheduler())
+        MsgBox(oBeldaZoDataLocal IsNot Nothing AndAlso oBeldaZoDataLocal.CheckScheduler())
     End Sub
 
     Private Sub Button5_Click(sender As Object, e As EventArgs) Handles Button5.Click
@@ -128,6 +128,6 @@ Public Class DSrvForm1
 
 
     Private Sub Button7_Click(sender As Object, e As EventArgs) Handles Button7.Click
-        MsgBox(oBeldaZoDataLocal.IsBeldaZoEnabled)
+        MsgBox(oBeldaZoDataLocal IsNot Nothing AndAlso oBeldaZoDataLocal.IsBeldaZoEnabled)
     End Sub
 End Class
