@@ -165,9 +165,9 @@ Public Class AllowAccessForm
         ElseIf res = 0 Then
             MessageBox.Show("Failed to Open URL", Application.ProductName)
         End If
-        ' Unlike the whitelist buttons, this closes the form even on failure, leaving
-        ' userOptionSelected unchanged.
-        Me.Close()
+        ' Unlike the whitelist buttons, this also closes the form when the login fails, leaving
+        ' userOptionSelected unchanged; after a prompt for the email or password it stays open.
+        If res >= 0 Then Me.Close()
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click

@@ -34,13 +34,16 @@ Public Class FormsTests
         Directory.CreateDirectory(Path.GetDirectoryName(msgFile))
         Dim savedMsg = If(File.Exists(msgFile), File.ReadAllText(msgFile), Nothing)
         GlobalSettings.AuthInfo.Email = email
-        Dim guard = StandIn.CloseMessageBoxesAfter(30)
+        Dim guard = StandIn.CloseMessageBoxesAfter(1)
         Try
             Using blocked As New SiteBlockedMsgForm With {.strURL = "http://games.example/page"}
                 blocked.Show()
                 StandIn.Find(Of Button)(blocked, "btnAllowAccess").PerformClick()
             End Using
             Dim allow = clsIMLBlocker.IsFormAlreadyOpen(GetType(AllowAccessForm))
+            ' Asked for the email, the parent can still enter it.
+            StandIn.Find(Of Button)(allow, "btnOpenURL").PerformClick()
+            Assert.False(allow.IsDisposed)
             StandIn.Find(Of TextBox)(allow, "UsernameTextBox").Text = email
             StandIn.Find(Of TextBox)(allow, "PasswordTextBox").Text = "pw"
             StandIn.Find(Of Button)(allow, "btnWhiteListDomain").PerformClick()
