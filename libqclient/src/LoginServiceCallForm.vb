@@ -127,8 +127,11 @@ Public Class LoginServiceCallForm
             End Select
 
         Catch ex As Exception
-            ' On an exception resultObj is left unchanged.
+            ' On an exception a login call gets the generic error text.
             Me.result = False
+            If Me.typeOfCall = LoginFunctions.Login Then
+                Me.resultObj = "Cannot get user information"
+            End If
         End Try
 
     End Sub
