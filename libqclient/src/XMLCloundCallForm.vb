@@ -98,6 +98,7 @@ Public Class XMLCloundCallForm
             Me.result = True
         Catch ex As Exception
             Me.result = False
+            Me.resultObj = Nothing
         End Try
     End Sub
 
