@@ -54,7 +54,7 @@ Public Class DSrvForm1
     ''' the settings to the form.
     ''' Messages left before the start are not acted on.
     ''' </summary>
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub DSrvForm1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         dtLastMessage = IO.File.GetLastWriteTime(GlobalSettings.GetMessageFilePath())
         GlobalObjects.InitMachineID()
         CheckForExpiry.CheckExpiry()

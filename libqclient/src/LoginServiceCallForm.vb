@@ -62,7 +62,7 @@ Public Class LoginServiceCallForm
         Return resultObj
     End Function
 
-    Private Sub XMLCloundCallForm_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub LoginServiceCallForm_Load(sender As Object, e As EventArgs) Handles Me.Load
 
     End Sub
 
@@ -70,7 +70,7 @@ Public Class LoginServiceCallForm
     ''' The worker starts on Shown rather than Load, so the dialog exists before the Close in
     ''' RunWorkerCompleted. The cancel flag is reset for each showing.
     ''' </summary>
-    Private Sub XMLCloundCallForm_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+    Private Sub LoginServiceCallForm_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         m_bCancelled = False
         BackgroundWorker1.RunWorkerAsync()
     End Sub

@@ -9,7 +9,7 @@ Public Class SiteBlockedMsgForm
 
     End Sub
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub SiteBlockedMsgForm_Load(sender As Object, e As EventArgs) Handles Me.Load
         ' Without a URL there is nothing to request access for.
         If String.IsNullOrEmpty(strURL) Then
             btnAllowAccess.Visible = False
