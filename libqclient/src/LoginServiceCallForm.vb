@@ -77,8 +77,6 @@ Public Class LoginServiceCallForm
 
     ' thread to make synchronous process appear async.
     Private Sub BackgroundWorker1_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
-        Dim _BackgroundWorker As System.ComponentModel.BackgroundWorker = CType(sender, System.ComponentModel.BackgroundWorker)
-
         ' Without a computer ID no call is made, and resultObj keeps its previous value.
         If String.IsNullOrEmpty(GlobalSettings.AuthInfo.ComputerID) Then
             Return

@@ -72,8 +72,6 @@ Public Class XMLCloundCallForm
     End Sub
 
     Private Sub BackgroundWorker1_DoWork(sender As Object, e As DoWorkEventArgs) Handles BackgroundWorker1.DoWork
-        Dim bw As BackgroundWorker = CType(sender, BackgroundWorker)
-
         ' With no ComputerID nothing is called, and result and resultObj keep their previous
         ' values.
         If String.IsNullOrEmpty(BeldaZoTree.GlobalSettings.AuthInfo.ComputerID) Then
