@@ -148,14 +148,14 @@ Public Class CheckForExpiry
 
             oAPiWrapper.IsNewVersionAvailable(GlobalSettings.AuthInfo.IMLVersion, "Windows", "Update", GlobalObjects.APIKey, oVersion)
             If oVersion IsNot Nothing Then
-                Dim str As String = ""
+                Dim updaterPath As String = ""
                 If Environment.Is64BitProcess Then
-                    str = "c:/windows/syswow64/BeldaZoUpdate.exe"
+                    updaterPath = "c:/windows/syswow64/BeldaZoUpdate.exe"
                 Else
-                    str = "c:/windows/system32/BeldaZoUpdate.exe"
+                    updaterPath = "c:/windows/system32/BeldaZoUpdate.exe"
                 End If
                 ' Each value is quoted separately, so spaces or quotes keep it one argument.
-                Process.Start(New ProcessStartInfo(str) With {.Arguments = QuoteArgument(oVersion.versionStr) & " " & QuoteArgument(oVersion.downloadURL)})
+                Process.Start(New ProcessStartInfo(updaterPath) With {.Arguments = QuoteArgument(oVersion.versionStr) & " " & QuoteArgument(oVersion.downloadURL)})
             End If
         Catch ex As Exception
         End Try
