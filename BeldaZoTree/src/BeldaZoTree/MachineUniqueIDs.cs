@@ -330,7 +330,15 @@ namespace BeldaZoTree
                         "&apikey=" + apiKey + "&UserName=" + Email;
 
 
-              string response = new StreamReader(WebRequest.Create(url).GetResponse().GetResponseStream()).ReadToEnd();
+              string response = "";
+              try
+              {
+                response = new StreamReader(WebRequest.Create(url).GetResponse().GetResponseStream()).ReadToEnd();
+              }
+              catch (WebException)
+              {
+                //offline or the API server unreachable: the stored user stays loaded
+              }
 
               if (response == "false")
               {

@@ -148,9 +148,8 @@ namespace MultiLang
             x.WriteStartElement("CultureSettings");
 
             x.WriteStartElement("StartupMode");
-            // The stored mode is always 1 (UseSavedCulture), whatever StartupMode holds, so the
-            // next start skips the dialog and applies the saved culture.
-            x.WriteString("1");
+            // The mode chosen with the radio buttons, as its integer value.
+            x.WriteString(((int)StartupMode).ToString());
             x.WriteEndElement();
             x.WriteStartElement("Culture");
             x.WriteString(SelectedCulture.Name);

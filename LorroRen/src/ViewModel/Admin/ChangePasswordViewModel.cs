@@ -92,7 +92,7 @@ namespace BeldaZo.ViewModel.Admin
         {
             try
             {
-                var tempuri = CommonSettings.AdvancedUserBaseUrl + "isUserExists" + "?Appname=" + CommonSettings.ApplicationName + "&Apikey=" + CommonSettings.ApiKey + "&Username=" + EmailId;
+                var tempuri = CommonSettings.AdvancedUserBaseUrl + "isUserExists" + "?Appname=" + CommonSettings.ApplicationName + "&Apikey=" + CommonSettings.ApiKey + "&Username=" + Uri.EscapeDataString(EmailId);
                 var webReq = HttpWebRequest.Create(tempuri);
                 var sr = new StreamReader(webReq.GetResponse().GetResponseStream());
                 var input = sr.ReadToEnd();
@@ -136,7 +136,7 @@ namespace BeldaZo.ViewModel.Admin
                     string url = "RetrievePassword";
                     string appname = CommonSettings.ApplicationName;
                     string apikey = CommonSettings.ApiKey;
-                    var tempuri = header + url + "?Appname=" + appname + "&Apikey=" + apikey + "&Username=" + username;
+                    var tempuri = header + url + "?Appname=" + appname + "&Apikey=" + apikey + "&Username=" + Uri.EscapeDataString(username);
                     var webReq = HttpWebRequest.Create(tempuri);
                     var sr = new StreamReader(webReq.GetResponse().GetResponseStream());
                     var input = sr.ReadToEnd();

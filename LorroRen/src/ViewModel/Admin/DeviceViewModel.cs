@@ -437,9 +437,8 @@ namespace BeldaZo.ViewModel.Admin
                         stringBuilder.Append("\r\n");
                     }
                     string strData = stringBuilder.ToString();
-                    // AppendAllText creates the file or adds to its end, so saving over an
-                    // existing file keeps its earlier contents.
-                    File.AppendAllText(filePath, strData);
+                    // Saving over an existing file replaces its contents.
+                    File.WriteAllText(filePath, strData);
                     Views.Admin.MessageWindow messageWindow = new Views.Admin.MessageWindow(Resources.Saved);
                     messageWindow.ShowDialog();
                 }

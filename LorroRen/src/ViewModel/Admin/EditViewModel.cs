@@ -271,6 +271,12 @@ namespace BeldaZo.ViewModel.Admin
             {
                 // A non-numeric IDField throws here, before any upload happens.
                 int id = Convert.ToInt32(m_objDevice.IDField);
+                if (SettingsItem == null)
+                {
+                    MessageWindow window = new MessageWindow(LorroRen.Resources.Please_select_existing_setting);
+                    window.ShowDialog();
+                    return;
+                }
                 if (!string.IsNullOrEmpty(PhotoField) && m_bUpdate)
                 {
                     if (!UpdateImage(m_Imagename, PhotoField))
@@ -280,15 +286,14 @@ namespace BeldaZo.ViewModel.Admin
                         return;
                     }
                 }
-                // A settings item must be selected. A null SettingsItem throws, and the update
-                // stops after the photo has already been uploaded.
                 int SettingsId = SettingsItem.ID;
                 if (string.IsNullOrEmpty(Name))
                 {
                     // Uri.EscapeDataString throws on null, so an empty name is sent instead.
                     Name = "";
                 }
-                string imageUrl = "https://device-images.example/" + m_Imagename;
+                // Without a newly picked photo the device keeps the one it has.
+                string imageUrl = string.IsNullOrEmpty(m_Imagename) ? m_objDevice.PhotoField : "https://device-images.example/" + m_Imagename;
                 string url = CommonSettings.SettingsBaseURI +
                             "UpdateDevice" +
                             "?appname=" + CommonSettings.ApplicationName +
